@@ -210,7 +210,7 @@ Public Class ExportQAD
             iProgress.Maximum = oResult.Total
             iProgress.Value = oResult.Count
             '<<<Setup Folder Name of Export Document>>>
-            FolderName = "I" & LANRERO.get_CurrentDate_YYMMDD("") & (LANRERO.CurrentTime_HHmm).Replace(":", "") & ".csv"
+            FolderName = "I" & LANRERO.CurrentDate_YYMMDD("") & (LANRERO.CurrentTime_HHmm).Replace(":", "") & ".csv"
             ' The file name has minute resolution. A second run in the same minute builds the same
             ' name, FileMode.CreateNew then throws IOException and the Catch reports it. The "P"
             ' prefix in Payment_Transaction keeps the two exports apart.
@@ -488,7 +488,7 @@ Public Class ExportQAD
             iProgress.Maximum = l_Result.Total
             iProgress.Value = l_Result.Count
             '<<<Setup Folder Name of Export Document>>>
-            FolderName = "P" & LANRERO.get_CurrentDate_YYMMDD("") & (LANRERO.CurrentTime_HHmm).Replace(":", "") & ".csv"
+            FolderName = "P" & LANRERO.CurrentDate_YYMMDD("") & (LANRERO.CurrentTime_HHmm).Replace(":", "") & ".csv"
             l_PathFileName = _InterfacePath & "\" & FolderName
             '<<<Open File>>>
             o_FileStream = New System.IO.FileStream(l_PathFileName, System.IO.FileMode.CreateNew, System.IO.FileAccess.Write, System.IO.FileShare.Read)

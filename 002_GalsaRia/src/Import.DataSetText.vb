@@ -1651,7 +1651,7 @@ Public Class Import
     ''' </summary>
     Friend Shared Function Import_DocumentType(ByRef iProgress As ProgressBar, ByVal xFileName As String) As ImportData.AffectRow
         Dim Document As New DocumentType
-        Dim DocType As DocumentType.DocumentType
+        Dim DocType As DocumentType.DocumentTypeType
         Dim AffectRow As ImportData.AffectRow = Nothing
         Dim TextDB As New DataSet
         Dim Result As Boolean = False
@@ -1674,7 +1674,7 @@ Public Class Import
                     Document.ERR = ""
                     RunText += 1
                     If Asc(CV.String(dr(0))) <> 26 Then
-                        DocType = New DocumentType.DocumentType
+                        DocType = New DocumentType.DocumentTypeType
                         DocType.DocumentTypeCode = CV.String(dr("DocumentTypeCode"))
                         DocType.DocumentTypeName = CV.String(dr("DocumentTypeName"))
                         DocType.WHSRef = CV.String(dr("WHSRef"))
