@@ -13,7 +13,7 @@ if [ ! -f "$conf" ]; then
 fi
 
 need=""
-for p in mono-complete mariadb-server odbc-mariadb unixodbc xvfb; do
+for p in mono-complete mariadb-server odbc-mariadb unixodbc xvfb xauth; do
   dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"
 done
 if [ -n "$need" ]; then
