@@ -10,7 +10,7 @@ Imports System.Text
 ''' </summary>
 Public Module TestDb
     Public ReadOnly ConnStr As String = "DRIVER={MySQL ODBC 8.0 Unicode Driver};SERVER=localhost;DATABASE=" &
-        If(Environment.GetEnvironmentVariable("GALSA_DB"), "galsaria") & ";UID=galsaria;PWD=galsaria;OPTION=67108864"
+        If(Environment.GetEnvironmentVariable("GALSA_DB"), "galsaria") & ";UID=galsaria;PWD=galsaria;OPTION=67108866"
     Private _Opened As Boolean
 
     Public Sub Connect()
