@@ -309,7 +309,7 @@ Public Class Amphur
     Friend Function Select_Amphur_Combobox_SelectALL(ByRef dsData As DataSet, ByVal iProvCode As String) As DataSet
         Try
 
-            cmdText &= " SELECT ' #1ALL' AS AmphurCode,'== Select All ==' AS AmphurDesc, 1 AS Seq"
+            cmdText = " SELECT ' #1ALL' AS AmphurCode,'== Select All ==' AS AmphurDesc, 1 AS Seq"
             cmdText &= " UNION "
             cmdText &= " SELECT AmphurCode,AmphurDesc, 2 AS Seq"
             cmdText &= " FROM Amphur"
