@@ -16,3 +16,93 @@ CREATE TABLE SystemConf (
   Value1 VARCHAR(255), Value2 VARCHAR(255), Value3 VARCHAR(255),
   PRIMARY KEY (Seq, PropertyName)
 );
+
+-- Customers (Customer*.vb, CustomerAddress.vb, DummyCustomer.vb, Outstanding.vb)
+CREATE TABLE Customer (
+  CustNo VARCHAR(20) NOT NULL PRIMARY KEY,
+  CustName VARCHAR(100), GroupCode VARCHAR(20), ShopTypeCode VARCHAR(20), RouteNo VARCHAR(20),
+  Contact1 VARCHAR(100), Contact2 VARCHAR(100), Addr1 VARCHAR(255), Addr2 VARCHAR(255),
+  Postcode VARCHAR(10), Tumbol VARCHAR(100), AmphurCode VARCHAR(20), ProvCode VARCHAR(20),
+  Phone VARCHAR(50), Email VARCHAR(100), Status VARCHAR(10), PayType VARCHAR(10),
+  Term SMALLINT DEFAULT 0, `Limit` DOUBLE DEFAULT 0, Balance DOUBLE DEFAULT 0,
+  AvgSale DOUBLE DEFAULT 0, AvgItem SMALLINT DEFAULT 0, OneTime SMALLINT DEFAULT 0,
+  Latitude VARCHAR(30), Longtitude VARCHAR(30), OnhandPoint DOUBLE DEFAULT 0, TotalSalesAmt DOUBLE DEFAULT 0,
+  BusinessType VARCHAR(50), Value1 VARCHAR(100), Value2 VARCHAR(100), Value3 VARCHAR(100),
+  AreaCode VARCHAR(20), RegionCode VARCHAR(20), PriceListNo VARCHAR(20), TemporaryBill SMALLINT DEFAULT 0,
+  CompanyID VARCHAR(20), BranchCode VARCHAR(20), TaxID VARCHAR(20), TaxBranchID VARCHAR(20),
+  Exported SMALLINT, ExportedDate DATETIME
+);
+
+CREATE TABLE CustomerAddress (
+  CustNo VARCHAR(20) NOT NULL, BranchNo VARCHAR(20) NOT NULL, BranchName VARCHAR(100),
+  Addr1 VARCHAR(255), Addr2 VARCHAR(255), Addr3 VARCHAR(255), Tumbol VARCHAR(100),
+  AmphurCode VARCHAR(20), ProvCode VARCHAR(20), Postcode VARCHAR(10), Phone VARCHAR(50),
+  Latitude VARCHAR(30), Longtitude VARCHAR(30),
+  PRIMARY KEY (CustNo, BranchNo)
+);
+
+CREATE TABLE CustomerPromotion (
+  CustNo VARCHAR(20) NOT NULL, DiscSeq VARCHAR(20), PriceListNo VARCHAR(20),
+  DiscPromByItem1 VARCHAR(20), DiscPromByItem2 VARCHAR(20), DiscPromByItem3 VARCHAR(20),
+  DiscPromByGroup1 VARCHAR(20), DiscPromByGroup2 VARCHAR(20), DiscPromByGroup3 VARCHAR(20),
+  FreeItemPromByItem1 VARCHAR(20), FreeItemPromByItem2 VARCHAR(20), FreeItemPromByItem3 VARCHAR(20),
+  FreeItemPromByGroup1 VARCHAR(20), FreeItemPromByGroup2 VARCHAR(20), FreeItemPromByGroup3 VARCHAR(20),
+  DirectShipPromByItem1 VARCHAR(20), DirectShipPromByItem2 VARCHAR(20), DirectShipPromByItem3 VARCHAR(20),
+  DirectShipPromByGroup1 VARCHAR(20), DirectShipPromByGroup2 VARCHAR(20), DirectShipPromByGroup3 VARCHAR(20),
+  KEY (CustNo)
+);
+
+CREATE TABLE CustPromotion (
+  CustNo VARCHAR(20) NOT NULL, PromType VARCHAR(20) NOT NULL, PromNo VARCHAR(20) NOT NULL,
+  CreatedDate VARCHAR(10), CreatedTime VARCHAR(8), Priority SMALLINT DEFAULT 0,
+  PRIMARY KEY (CustNo, PromType, PromNo)
+);
+
+CREATE TABLE PromHeader (
+  PromType VARCHAR(20) NOT NULL, PromNo VARCHAR(20) NOT NULL, PromDesc VARCHAR(255),
+  Ordering INT DEFAULT 0, Alway SMALLINT DEFAULT 0, StartDate VARCHAR(10), EndDate VARCHAR(10),
+  Approved SMALLINT DEFAULT 0,
+  PRIMARY KEY (PromType, PromNo)
+);
+
+CREATE TABLE CustomerAttribute (
+  CustNo VARCHAR(20) NOT NULL, TableCode VARCHAR(20) NOT NULL, DataCode VARCHAR(20),
+  PRIMARY KEY (CustNo, TableCode)
+);
+
+CREATE TABLE CustomerComboSet (
+  CustNo VARCHAR(20) NOT NULL, CSetNo VARCHAR(20) NOT NULL, CreatedDateTime DATETIME,
+  PRIMARY KEY (CustNo, CSetNo)
+);
+
+CREATE TABLE CustOneTime (
+  SalesNo VARCHAR(20) NOT NULL, DocNo VARCHAR(30) NOT NULL, CustName VARCHAR(100),
+  Addr1 VARCHAR(255), Addr2 VARCHAR(255), Tumbol VARCHAR(100), AmphurCode VARCHAR(20),
+  ProvCode VARCHAR(20), Postcode VARCHAR(10), Tel VARCHAR(50), CompanyID VARCHAR(20),
+  BranchCode VARCHAR(20), Latitude VARCHAR(30), Longitude VARCHAR(30), NewOneTime SMALLINT DEFAULT 0,
+  ShopTypeCode VARCHAR(20), TripGroupCode VARCHAR(20), Export SMALLINT DEFAULT 0,
+  TaxID VARCHAR(20), TaxBranchID VARCHAR(20),
+  last_modified TIMESTAMP DEFAULT CURRENT_TIMESTAMP ON UPDATE CURRENT_TIMESTAMP,
+  PRIMARY KEY (SalesNo, DocNo)
+);
+
+CREATE TABLE CustomerRoute (
+  CustNo VARCHAR(20) NOT NULL, RouteNo VARCHAR(20) NOT NULL,
+  PRIMARY KEY (CustNo, RouteNo)
+);
+
+CREATE TABLE RouteInfo (
+  RouteNo VARCHAR(20), SalesNo VARCHAR(20)
+);
+
+CREATE TABLE CustomerPurchase (
+  CustNo VARCHAR(20), PeriodID VARCHAR(20)
+);
+
+CREATE TABLE Outstanding (
+  CustNo VARCHAR(20) NOT NULL, InvNumber VARCHAR(30) NOT NULL, InvDate VARCHAR(10),
+  Balance DOUBLE DEFAULT 0, PayTotal DOUBLE DEFAULT 0, Completely SMALLINT DEFAULT 0,
+  TransferAmt DOUBLE DEFAULT 0, CompanyID VARCHAR(20), BranchCode VARCHAR(20),
+  last_modified TIMESTAMP DEFAULT CURRENT_TIMESTAMP ON UPDATE CURRENT_TIMESTAMP,
+  PRIMARY KEY (CustNo, InvNumber)
+);

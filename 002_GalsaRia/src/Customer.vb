@@ -6,14 +6,14 @@ Partial Public Class Customer
 #Region "Public  params"
     ''' <summary>
     ''' Filled by the import and GPS methods when they fail; read it right after a call that
-    ''' returned False.
+    ''' returned False. Callers clear it by assigning "" before each row.
     ''' </summary>
     Friend Property ERR() As String
         Get
             Return _ERR
         End Get
         Set(ByVal value As String)
-            _ERR = ""
+            _ERR = value
         End Set
     End Property
 #End Region

@@ -5,15 +5,15 @@ Public Class CustomerAddress
 
     Private _ERR As String
     ''' <summary>
-    ''' Only this class sets the message. Assigning any value from outside leaves the stored text
-    ''' empty, so callers use assignment only to reset it.
+    ''' Filled by the import methods when they fail. Callers clear it by assigning "" before each
+    ''' row.
     ''' </summary>
     Friend Property ERR() As String
         Get
             Return _ERR
         End Get
         Set(ByVal value As String)
-            _ERR = ""
+            _ERR = value
         End Set
     End Property
 

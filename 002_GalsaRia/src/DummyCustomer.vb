@@ -19,7 +19,7 @@ Public Class DummyCustomer
             Return _ERR
         End Get
         Set(ByVal value As String)
-            _ERR = ""
+            _ERR = value
         End Set
     End Property
 

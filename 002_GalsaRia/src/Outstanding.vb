@@ -10,7 +10,7 @@ Public Class Outstanding
             Return _ERR
         End Get
         Set(ByVal value As String)
-            _ERR = ""
+            _ERR = value
         End Set
     End Property
 
