@@ -66,6 +66,7 @@ CREATE TABLE UnitOfItem (
   UnitFactor DOUBLE DEFAULT 0, UnitPrice DOUBLE DEFAULT 0, UnitCost DOUBLE DEFAULT 0,
   Barcode VARCHAR(50), UnitStatus VARCHAR(10),
   PRIMARY KEY (ItemCode, UnitCode)
+);
 
 -- Customers (Customer*.vb, CustomerAddress.vb, DummyCustomer.vb, Outstanding.vb)
 CREATE TABLE Customer (
