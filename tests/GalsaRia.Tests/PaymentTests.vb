@@ -216,4 +216,33 @@ Public Class PaymentTests
         Assert.Empty(after.Tables("TransferMoneyHeader").Select("DocNo = 'I6A-PT1'"))
         Assert.Empty(Dialogs.Shown())
     End Sub
+
+    <Fact>
+    Public Sub Export_reads_keep_a_non_admin_user_to_the_branches_of_his_employee_code()
+        Clean("I6A-P11", "I6A-P12")
+        Exec("DELETE FROM Sales WHERE SalesNo = 'I6A-PS11'")
+        Exec("INSERT INTO Sales(SalesNo, VanNo) VALUES('I6A-PS11', 'I6A-PV11')")
+        Exec("DELETE FROM EmpOfBranch WHERE EmpCode = 'I6A-PE1'")
+        Exec("INSERT INTO EmpOfBranch(EmpCode, BranchCode) VALUES('I6A-PE1', 'I6A-PB1')")
+        AddHeader("I6A-P11", "2001/06/01", "P", "I6A-PS11", "I6A-PC11")
+        AddHeader("I6A-P12", "2001/06/01", "P", "I6A-PS11", "I6A-PC11")
+        Exec("UPDATE PaymentHeader SET BranchCode = CASE PaymentNo WHEN 'I6A-P11' THEN 'I6A-PB1' ELSE 'I6A-PB2' END WHERE SalesNo = 'I6A-PS11'")
+        Dim p As New Payment
+        Try
+            mDeclaration.Login_Account.GroupID = "Sales"
+            mDeclaration.Login_Account.UserID = "I6A-PU1"
+            mDeclaration.Login_Account.EmpCode = "I6A-PE1"
+            Assert.Equal({"I6A-P11"}, Rows(p.Select_Header_Export_Express(New DataSet, True).Tables("PaymentHeader"), "SalesNo = 'I6A-PS11'", "PaymentNo"))
+            ' Without an employee code the user ID is looked up as one.
+            mDeclaration.Login_Account.UserID = "I6A-PE1"
+            mDeclaration.Login_Account.EmpCode = ""
+            Assert.Equal({"I6A-P11"}, Rows(p.Select_Header_Export_Express(New DataSet, True).Tables("PaymentHeader"), "SalesNo = 'I6A-PS11'", "PaymentNo"))
+            mDeclaration.Login_Account.GroupID = " Administrator "
+            Assert.Equal({"I6A-P11", "I6A-P12"}, Rows(p.Select_Header_Export_Express(New DataSet, True).Tables("PaymentHeader"), "SalesNo = 'I6A-PS11'", "PaymentNo"))
+        Finally
+            mDeclaration.Login_Account.GroupID = "admin"
+            mDeclaration.Login_Account.UserID = ""
+        End Try
+        Assert.Empty(Dialogs.Shown())
+    End Sub
 End Class
