@@ -10,23 +10,21 @@ Public Class TransacTests
     Public Sub New()
         Connect()
         mDeclaration.Login_Account = New UserAccount.UserAccountRecord With {.GroupID = "admin", .EmpCode = "", .UserID = "t6b"}
-        Exec("DELETE FROM Unit WHERE UnitCode = 'T6BU'")
-        Exec("INSERT INTO Unit(UnitCode, UnitName) VALUES('T6BU', 'Box')")
-        Exec("DELETE FROM Item WHERE ItemCode = 'T6B-I1'")
-        Exec("INSERT INTO Item(ItemCode, ItemDesc, UnitName, PackSize) VALUES('T6B-I1', 'Soap T6B', 'Box', 12)")
-        Exec("DELETE FROM Customer WHERE CustNo = 'T6B-C1'")
-        Exec("INSERT INTO Customer(CustNo, CustName, PayType, AmphurCode, ProvCode) VALUES('T6B-C1', 'Shop T6B', 'CA', 'Z601', 'Z6')")
-        Exec("DELETE FROM Amphur WHERE AmphurCode = 'Z601'")
-        Exec("INSERT INTO Amphur(AmphurCode, ProvCode, AmphurDesc) VALUES('Z601', 'Z6', 'Amphur Z')")
-        Exec("DELETE FROM Province WHERE ProvCode = 'Z6'")
-        Exec("INSERT INTO Province(ProvCode, ProvDesc) VALUES('Z6', 'Province Z')")
-        Exec("DELETE FROM Sales WHERE SalesNo = 'T6BS'")
-        Exec("INSERT INTO Sales(SalesNo, VanNo, BranchCode) VALUES('T6BS', 'T6BV', 'T6BB')")
-        Exec("DELETE FROM RouteInfo WHERE RouteNo = 'T6BR'")
-        Exec("INSERT INTO RouteInfo(RouteNo, SalesNo) VALUES('T6BR', 'T6BS')")
-        Exec("DELETE FROM RefundType WHERE RTypeCode = 'T6BR'")
-        Exec("INSERT INTO RefundType(RTypeCode, RTypeDesc, IsIncrement) VALUES('T6BR', 'Damaged', 1)")
+        Seed("Unit", "UnitCode", "UnitCode, UnitName", "'T6BU', 'Box'")
+        Seed("Item", "ItemCode", "ItemCode, ItemDesc, UnitName, PackSize", "'T6B-I1', 'Soap T6B', 'Box', 12")
+        Seed("Customer", "CustNo", "CustNo, CustName, PayType, AmphurCode, ProvCode", "'T6B-C1', 'Shop T6B', 'CA', 'Z601', 'Z6'")
+        Seed("Amphur", "AmphurCode", "AmphurCode, ProvCode, AmphurDesc", "'Z601', 'Z6', 'Amphur Z'")
+        Seed("Province", "ProvCode", "ProvCode, ProvDesc", "'Z6', 'Province Z'")
+        Seed("Sales", "SalesNo", "SalesNo, VanNo, BranchCode", "'T6BS', 'T6BV', 'T6BB'")
+        Seed("RouteInfo", "RouteNo", "RouteNo, SalesNo", "'T6BR', 'T6BS'")
+        Seed("RefundType", "RTypeCode", "RTypeCode, RTypeDesc, IsIncrement", "'T6BR', 'Damaged', 1")
         Dialogs.Shown()
+    End Sub
+
+    ''' <summary>Replaces the row whose key is the first value.</summary>
+    Private Shared Sub Seed(ByVal table As String, ByVal key As String, ByVal columns As String, ByVal values As String)
+        Exec("DELETE FROM " & table & " WHERE " & key & " = " & values.Split(","c)(0))
+        Exec("INSERT INTO " & table & "(" & columns & ") VALUES(" & values & ")")
     End Sub
 
     Private Shared Sub Clean(ByVal prefix As String)
