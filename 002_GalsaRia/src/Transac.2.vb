@@ -138,7 +138,7 @@ Partial Public Class Transac
                       CStr(record.ItemDisc) & ", " & _
                       CStr(record.AvgGroupDisc) & ", " & CStr(record.AvgCustDisc) & ", " & _
                       CStr(record.AvgShopTypeDisc) & ", " & _
-                      CStr(record.AvgDiscPer) & ", " & _
+                      CStr(record.NetAmount) & ", " & _
                       CStr(record.VatAmount) & _
                       ")"
             recordAffect = Execute_NonQuery()
@@ -162,7 +162,7 @@ Partial Public Class Transac
                       CStr(record.ItemDisc) & ", " & _
                       CStr(record.AvgGroupDisc) & ", " & CStr(record.AvgCustDisc) & ", " & _
                       CStr(record.AvgShopTypeDisc) & ", " & _
-                      CStr(record.AvgDiscPer) & ", " & _
+                      CStr(record.NetAmount) & ", " & _
                       CStr(record.VatAmount) & _
                       ")"
             recordAffect = Execute_NonQuery()

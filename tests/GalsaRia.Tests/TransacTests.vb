@@ -107,7 +107,9 @@ Public Class TransacTests
         Assert.Equal(1S, t.AddARHeader(h))
         Assert.False(t.AddARHeader_Import(h))
         Dim l As Transac.TransacDetailType = Line("T6B-AR1", "3", 1, 12)
+        l.NetAmount = 120 : l.AvgDiscPer = 5
         Assert.Equal(1S, t.AddARDetail(l))
+        Assert.Equal(120.0, CDbl(Scalar("SELECT NetAmount FROM ARDetail WHERE DocNo = 'T6B-AR1' AND Seq = 1")))
 
         h.DocStatus = "P" : h.NetTotal = 60
         Assert.Equal(1S, t.EditARHeader(h))
