@@ -16,3 +16,17 @@ CREATE TABLE SystemConf (
   Value1 VARCHAR(255), Value2 VARCHAR(255), Value3 VARCHAR(255),
   PRIMARY KEY (Seq, PropertyName)
 );
+
+-- SmartGenerate call card (001_SmartGenerateDATAEndPeriod/src/GenerateData.vb)
+CREATE TABLE OrderHistory (
+  CustNo VARCHAR(50), SalesNo VARCHAR(50), DocDate VARCHAR(10),
+  ItemCode VARCHAR(50), UnitCode VARCHAR(50),
+  OrderQty DOUBLE, StockQty DOUBLE,
+  KEY (CustNo, DocDate, ItemCode)
+);
+
+CREATE TABLE OrderHistory_del (
+  CustNo VARCHAR(50), SalesNo VARCHAR(50), DocDate VARCHAR(10),
+  ItemCode VARCHAR(50), UnitCode VARCHAR(50),
+  OrderQty DOUBLE, StockQty DOUBLE
+);

@@ -243,12 +243,18 @@ Public Class frmSmartGenerate
             For Each myDataRow In myDataSet.Tables("dtCust").Rows
                 ' The date view is re-filtered per customer. The counters below are reset here so
                 ' totals never carry over between customers.
-                myDataView.RowFilter = "CustNo = '" & myDataRow("CustNo") & "'"
+                myDataView.RowFilter = "CustNo = " & CSQ(myDataRow("CustNo"))
                 NumCall = 0
                 NumCustItem = 0
                 SumQty_Doc = 0
                 SumPrice = 0
+                LastInvdate = ""
                 For Each myDataRowView In myDataView
+                    ' Only the first NumOrder distinct invoice dates, in dtDate's row order, feed
+                    ' the averages: the loop ends at the first row of the next date.
+                    If NumCall = NumOrder AndAlso LastInvdate <> myDataRowView("InvDate") Then
+                        Exit For 'เอาออก ไม่งั้น จะข้ามไป  ดึง CustNo คนที่สอง
+                    End If
                     '-------------------------------------------
                     ' SumNetTotal > 0 แสดงว่า ผปก  เข้าเยี่ยมลูกค้า
                     ' เป็นจำนวน น้อยกว่า  = จำนวน item จะได้ว่า จำนวน วันได้  item เท่าไร
@@ -290,12 +296,6 @@ Public Class frmSmartGenerate
                     If LastInvdate <> myDataRowView("InvDate") Then
                         NumCall = NumCall + 1
                         LastInvdate = myDataRowView("InvDate")
-                    End If
-
-                    ' Only the first NumOrder distinct invoice dates, in dtDate's row order, feed
-                    ' the averages.
-                    If NumCall = NumOrder Then
-                        Exit For 'เอาออก ไม่งั้น จะข้ามไป  ดึง CustNo คนที่สอง
                     End If
 
                 Next
