@@ -23,9 +23,13 @@ Public Class SmartGenerateTests
     ''' Runs the form on an STA thread until Application.Exit ends its loop (at most 60 s), then opens
     ''' the shared connection again, which the form closes as it ends.
     ''' </summary>
-    Private Shared Sub RunProgram(ByVal plainConnStr As String)
+    Private Shared Function RunProgram(ByVal plainConnStr As String) As SmartGenerateDATA_EndPeriod.frmSmartGenerate
         WriteIni(plainConnStr)
-        Dim loop_ As New Threading.Thread(Sub() Windows.Forms.Application.Run(New SmartGenerateDATA_EndPeriod.frmSmartGenerate))
+        Dim form As SmartGenerateDATA_EndPeriod.frmSmartGenerate = Nothing
+        Dim loop_ As New Threading.Thread(Sub()
+                                              form = New SmartGenerateDATA_EndPeriod.frmSmartGenerate
+                                              Windows.Forms.Application.Run(form)
+                                          End Sub)
         loop_.SetApartmentState(Threading.ApartmentState.STA)
         loop_.IsBackground = True
         loop_.Start()
@@ -33,7 +37,8 @@ Public Class SmartGenerateTests
         LANRERO.ConnectionString = ConnStr
         Assert.True(New Database().Open_Connection())
         Assert.True(ended, "the program did not exit by itself")
-    End Sub
+        Return form
+    End Function
 
     Private Shared Function LoginRows() As Integer
         Return CInt(Scalar("SELECT COUNT(*) FROM UserLog WHERE UserID = 'appadmin' AND CmdText = 'Connect Database'"))
@@ -79,8 +84,14 @@ Public Class SmartGenerateTests
     Public Sub P1_the_program_reads_DBConnect_ini_connects_and_logs_appadmin_in()
         Exec("DELETE FROM UserLog WHERE UserID = 'appadmin'")
         LANRERO.DB_DRIVER = ""
-        RunProgram(ConnStr)
-        Assert.Equal("MySQL ODBC", LANRERO.DB_DRIVER)
+        Dim driver As String
+        Try
+            RunProgram(ConnStr)
+        Finally
+            driver = LANRERO.DB_DRIVER
+            LANRERO.DB_DRIVER = "MySQL ODBC"
+        End Try
+        Assert.Equal("MySQL ODBC", driver)
         Assert.Equal(1, LoginRows())
     End Sub
 
@@ -102,7 +113,7 @@ Public Class SmartGenerateTests
         AddInvoice("SGP-I2", "SGP1", "2026/03/08", 300, "A:4")
         AddInvoice("SGP-I3", "SGP1", "2026/03/09", 900, "C:9", status:="N")
         AddStockCount("SGP-K1", "SGP1", "2026/03/08", "A", 7)
-        RunProgram(ConnStr)
+        Assert.Matches("^CallCard:\r\n Started=.+  Finshed=.+\r\n$", RunProgram(ConnStr).lblFinshed.Text)
         Assert.Equal({"2026/03/01 A 2 -", "2026/03/01 B 1 -", "2026/03/08 A 4 7"}, History("SGP1"))
         Assert.Empty(History("SGP-old"))
         Assert.Equal("1 200", Averages("SGP1"))
@@ -126,13 +137,16 @@ Public Class SmartGenerateTests
         AddInvoice("SGR-B3", "SGR2", "2026/03/29", 40, "A:1")
         AddInvoice("SGR-B2", "SGR2", "2026/03/28", 40, "A:1")
         AddInvoice("SGR-B1", "SGR2", "2026/03/27", 40, "Z:1")
-        ' A counted item that no invoice line of the date holds becomes a history row of its own.
+        ' A counted item that no invoice line of the date holds becomes a history row of its own,
+        ' once, also on a date with two salesmen.
         AddStockCount("SGR-K1", "SGR2", "2026/04/02", "E", 5)
+        AddStockCount("SGR-K2", "SGR1", "2026/04/02", "E", 3)
         RunProgram(ConnStr)
         Assert.DoesNotContain(History("SGR1"), Function(h) h.StartsWith("2026/04/01"))
-        Assert.Contains("2026/04/02 B 2 -", History("SGR1"))
-        ' 9 lines over 5 visits (a visit is a salesman's date): 9 \ 5 = 1 line, 401 / 5 = 80.2
-        Assert.Equal("1 80.2", Averages("SGR1"))
+        Assert.Equal({"2026/04/02 A 1 -", "2026/04/02 B 2 -", "2026/04/02 C 1 -", "2026/04/02 E - 3"}, History("SGR1").Where(Function(h) h.StartsWith("2026/04/02")))
+        ' 10 lines, E among them, over 5 visits (a visit is a salesman's date): 10 \ 5 = 2 lines,
+        ' 401 / 5 = 80.2
+        Assert.Equal("2 80.2", Averages("SGR1"))
         Assert.DoesNotContain(History("SGR2"), Function(h) h.Contains(" Z "))
         Assert.Contains("2026/04/02 E - 5", History("SGR2"))
         ' 6 lines, the counted E among them, over 4 visits: 6 \ 4 = 1
