@@ -371,3 +371,17 @@ CREATE TABLE CustStockDetail (
 CREATE TABLE Supplier (
   SuppCode VARCHAR(20) NOT NULL PRIMARY KEY
 );
+
+-- SmartGenerate call card (001_SmartGenerateDATAEndPeriod/src/GenerateData.vb)
+CREATE TABLE OrderHistory (
+  CustNo VARCHAR(50), SalesNo VARCHAR(50), DocDate VARCHAR(10),
+  ItemCode VARCHAR(50), UnitCode VARCHAR(50),
+  OrderQty DOUBLE, StockQty DOUBLE,
+  KEY (CustNo, DocDate, ItemCode)
+);
+
+CREATE TABLE OrderHistory_del (
+  CustNo VARCHAR(50), SalesNo VARCHAR(50), DocDate VARCHAR(10),
+  ItemCode VARCHAR(50), UnitCode VARCHAR(50),
+  OrderQty DOUBLE, StockQty DOUBLE
+);
