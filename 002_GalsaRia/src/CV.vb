@@ -134,13 +134,13 @@ Public Class CV
         Return (__Result)
     End Function
 
-    'คืนค่าวันที่ในรูปแบบ "YYYY/MM/DD"
+    'คืนค่าวันที่ในรูปแบบ "YY/MM/DD"
     Public Shared Function StringDateEN_YYMMDD(ByVal value As Date, ByVal Split As String) As String
         Dim __Result As String = ""
         Try
             If IsDBNull(value) OrElse value = Nothing Then Return ("")
 
-            Dim __YYYY As String = value.Year.ToString("00")
+            Dim __YYYY As String = (value.Year Mod 100).ToString("00")
             Dim __MM As String = value.Month.ToString("00")
             Dim __DD As String = value.Day.ToString("00")
 
@@ -420,6 +420,7 @@ Public Class CV
                 For Lhalf = I + 1 To L
                     MyCh = Mid(Trim(MyDigit), Lhalf, 1)
                     MyNumber = Val(MyStrTemp)
+                    If MyCh = "0" Then Check = True
                     If MyCh <> "0" Then
                         Select Case MyCh '                                 ลงเลข 0 ทุก หลัก
                             Case 9

@@ -376,9 +376,9 @@ Public Class GroupPermission
 
     Friend Function Select_GroupPermission(ByRef dsData As DataSet) As DataSet
         Try
-            cmdText = " SELECT GroupID,TaskID,Viewed,Created,Modified,Deleted,Approved" & _
+            cmdText = " SELECT GroupID,MenuID,Viewed,Created,Modified,Deleted,Approved" & _
                       " FROM GroupPermission" & _
-                      " ORDER BY GroupID,TaskID"
+                      " ORDER BY GroupID,MenuID"
             Call Fill_DataSet(dsData, "GroupPermission")
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Select_GroupPermission", MessageBoxButtons.OK, MessageBoxIcon.Error)

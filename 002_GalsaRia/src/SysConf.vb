@@ -477,15 +477,14 @@ Public Class SysConf
     Friend Function Get_SystemConfig_Value1_Integer(ByVal xPropertyName As String, ByRef LANRERO_Use As Integer) As Boolean
         Try
             cmdText = " SELECT Value1 FROM SystemConf WHERE PropertyName = " & CSQ(xPropertyName)
-            LANRERO_Use = Me.Execute_Scalar_Integer
-            LANRERO_Use = S3DES.DecryptData(LANRERO_Use)
+            LANRERO_Use = S3DES.DecryptData(Me.Execute_Scalar_String)
         Catch ex As Exception
             LANRERO_Use = 0
         End Try
     End Function
     Friend Function Exist_SystemConfig(ByVal xPropertyName As String) As Boolean
         Try
-            cmdText = " SELECT PropertyName FROM SystemConf WHERE PropertyName = " & CSQ(xPropertyName)
+            cmdText = " SELECT COUNT(PropertyName) FROM SystemConf WHERE PropertyName = " & CSQ(xPropertyName)
             recordAffect = Me.Execute_Scalar_Integer
             If recordAffect > 0 Then
                 Exist_SystemConfig = True

@@ -75,7 +75,7 @@ Module mdlFunction
             Else
                 icmdtext += " AND"
             End If
-            If Login_Account.UserID.Trim = "" Then
+            If Login_Account.EmpCode.Trim <> "" Then
                 icmdtext += " " & iPrefix_Table & "SalesNo IN (SELECT DISTINCT EmpCode FROM Employee WHERE EmpCode = " & CSQ(Login_Account.EmpCode) & " OR ManagerNo = " & CSQ(Login_Account.EmpCode) & ")"
             Else
 
@@ -111,7 +111,7 @@ Module mdlFunction
                 icmdtext += " AND"
             End If
 
-            If Login_Account.UserID.Trim = "" Then
+            If Login_Account.EmpCode.Trim <> "" Then
                 icmdtext += " SalesNo IN (SELECT DISTINCT EmpCode FROM Employee WHERE EmpCode = " & CSQ(Login_Account.EmpCode) & " OR ManagerNo = " & CSQ(Login_Account.EmpCode) & ")"
             Else
                 If Login_Account.EmpCode.Trim = "" Then
