@@ -134,13 +134,13 @@ Public Class CV
         Return (__Result)
     End Function
 
-    'คืนค่าวันที่ในรูปแบบ "YY/MM/DD"
+    'คืนค่าวันที่ในรูปแบบ "YYYY/MM/DD"
     Public Shared Function StringDateEN_YYMMDD(ByVal value As Date, ByVal Split As String) As String
         Dim __Result As String = ""
         Try
             If IsDBNull(value) OrElse value = Nothing Then Return ("")
 
-            Dim __YYYY As String = (value.Year Mod 100).ToString("00")
+            Dim __YYYY As String = value.Year.ToString("00")
             Dim __MM As String = value.Month.ToString("00")
             Dim __DD As String = value.Day.ToString("00")
 

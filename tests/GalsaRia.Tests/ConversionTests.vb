@@ -25,7 +25,7 @@ Public Class ConversionTests
         Dim d As New Date(2024, 3, 5, 7, 8, 9)
         Assert.Equal("2024/03/05", CV.StringDateEN(d))
         Assert.Equal("2024-03-05", CV.StringDateEN(d, "-"))
-        Assert.Equal("240305", CV.StringDateEN_YYMMDD(d, ""))
+        Assert.Equal("20240305", CV.StringDateEN_YYMMDD(d, ""))
         Assert.Equal("05/03/2567", CV.StringDateTH(d))
         Assert.Equal("", CV.StringDateEN(Nothing))
         Assert.Equal("07:08:09", CV.StringTime(d, ":"))
