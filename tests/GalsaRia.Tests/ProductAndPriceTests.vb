@@ -52,16 +52,16 @@ Public Class ProductAndPriceTests
         Assert.Equal(2.5F, r.Factor10)
         Assert.Equal("1"c, r.VatStatus)
         Assert.Equal(0, CInt(Scalar("SELECT Approved FROM Item WHERE ItemCode = 'i4bP1'")))
-        Assert.Empty(p.GetProductByClass("i4bC").Tables("Product").Rows)
+        Assert.Empty(Codes(p.GetProductByClass("i4bC").Tables("Product"), "ItemCode", "i4bP1"))
 
         r.ItemDesc = "Cola" : r.Approved = 1 : r.SuperSKU = ""
         Assert.Equal(1, CInt(p.EditProduct(r)))
         Assert.Equal("Cola", p.GetProductName("i4bP1"))
-        Assert.Equal({"i4bP1"}, Codes(p.GetProductByCategory("i4bG").Tables("Product"), "ItemCode"))
+        Assert.Equal({"i4bP1"}, Codes(p.GetProductByCategory("i4bG").Tables("Product"), "ItemCode", "i4bP1"))
         Dim view As DataRow = p.GetProductByItemCode_View("i4bP1").Tables("Product").Rows(0)
         Assert.Equal("Drinks", view("ClassName"))
         Assert.Equal("Soda", view("CategoryName"))
-        Assert.Equal({"i4bP1"}, Codes(p.GetProductForLookup("i4bC", "i4bG", False), "ItemCode"))
+        Assert.Equal({"i4bP1"}, Codes(p.GetProductForLookup("i4bC", "i4bG", False), "ItemCode", "i4bP1"))
 
         Assert.Equal(1, CInt(p.AddBarcode("i4b885001", "i4bP1")))
         Assert.Equal("i4b885001", p.GetBarcodeByItemCode("i4bP1"))
@@ -86,7 +86,7 @@ Public Class ProductAndPriceTests
             "INSERT INTO ProductGroupDetail(GroupCode, ItemCode) VALUES('i4bPG', 'i4bL1')",
             "INSERT INTO Sales(SalesNo, GroupCode) VALUES('i4bS', 'i4bPG')",
             "INSERT INTO StockOnVan(VanNo, ItemCode, OnhandQty, DamageQty) VALUES('i4bV', 'i4bL1', 0, 2), ('i4bV', 'i4bL2', 5, 0)")
-        Assert.Equal({"i4bL1", "i4bL2"}, Codes(p.GetProductByClass("i4bC").Tables("Product"), "ItemCode"))
+        Assert.Equal({"i4bL1", "i4bL2"}, Codes(p.GetProductByClass("i4bC").Tables("Product"), "ItemCode", "i4bL"))
         Assert.Equal({"i4bL1"}, Codes(p.GetProductByClass("i4bC", "i4bS").Tables("Product"), "ItemCode"))
         Assert.True(p.Get_Product_by_Salesman_Product("i4bL1", "i4bS").IsRecord)
         Assert.False(p.Get_Product_by_Salesman_Product("i4bL2", "i4bS").IsRecord)
@@ -96,14 +96,14 @@ Public Class ProductAndPriceTests
         ' A super SKU groups items under a head item; only the head is offered where heads are asked for.
         p.Update_Product_SuperSKU_Selected("i4bL1", "'i4bL1','i4bL2'")
         Assert.Equal({"i4bL1", "i4bL2"}, Codes(Query("SELECT ItemCode FROM Item WHERE SuperSKU = 'i4bL1' ORDER BY ItemCode"), "ItemCode"))
-        Assert.Equal({"i4bL1"}, Codes(p.GetProductForLookup_Class("i4bC", True), "ItemCode"))
+        Assert.Equal({"i4bL1"}, Codes(p.GetProductForLookup_Class("i4bC", True), "ItemCode", "i4bL"))
         Assert.True(p.Exist_Product_SuperSKU("i4bL1"))
         p.Update_Product_SuperSKU_Selected("i4bL9", "'i4bL1'); DELETE FROM Item; --")
         Assert.Equal(2, CInt(Scalar("SELECT COUNT(*) FROM Item WHERE SuperSKU = 'i4bL1'")))
         p.Clear_Product_SuperSKU("i4bL1")
         Dim ds As New DataSet
         Assert.True(p.Select_Product_Check(ds, "i4bC", "i4bG", True))
-        Assert.Equal({"i4bL1", "i4bL2"}, Codes(ds.Tables("Product"), "ItemCode"))
+        Assert.Equal({"i4bL1", "i4bL2"}, Codes(ds.Tables("Product"), "ItemCode", "i4bL"))
     End Sub
 
     <Fact>
@@ -183,10 +183,10 @@ Public Class ProductAndPriceTests
         Assert.Equal(120.0, p.Get_PriceList_Default_UnitPrice("i4bPLI", "i4bPL1"))
         Assert.Equal(10.0, p.Get_PriceList_Smallest_UnitPrice("i4bPLI", "i4bPL1"))
 
-        Assert.Empty(Codes(pl.GetPriceListAll().Tables("PriceList"), "PriceListNo"))
+        Assert.Empty(Codes(pl.GetPriceListAll().Tables("PriceList"), "PriceListNo", "i4bPL1"))
         Assert.True(pl.Approved_GroupPriceList("i4bPL1"))
         Dim all As DataTable = pl.GetPriceListAll().Tables("PriceList")
-        Assert.Equal({"i4bPL1  Retail 2"}, Codes(all, "PriceListDesc"))
+        Assert.Equal({"i4bPL1  Retail 2"}, Codes(all, "PriceListDesc", "i4bPL1"))
 
         Assert.Equal(2, CInt(pl.DeletePriceListItemByPriceNo("i4bPL1")))
         Assert.Equal(1, CInt(pl.DeletePriceListByPriceNo("i4bPL1")))
