@@ -167,6 +167,7 @@ Public Class TripAndDocumentTests
     <Fact>
     Public Sub DocumentType_add_check_update_and_import()
         Run("DELETE FROM DocumentType WHERE DocumentTypeCode IN ('i4bD1', 'i4bD2')")
+        Dialogs.Shown()
         Dim dt As New DocumentType
         Dim rec As New DocumentType.DocumentTypeType With {.DocumentTypeCode = "i4bD1", .DocumentTypeName = "Invoice", .WHSRef = "W1"}
         Assert.True(dt.AddDocumentType(rec))
