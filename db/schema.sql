@@ -147,7 +147,7 @@ CREATE TABLE RouteInfo (
 );
 
 CREATE TABLE CustomerPurchase (
-  CustNo VARCHAR(20), PeriodID VARCHAR(20)
+  CustNo VARCHAR(20), PeriodID VARCHAR(20), NetTotal DOUBLE DEFAULT 0
 );
 
 CREATE TABLE Outstanding (

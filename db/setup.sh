@@ -38,5 +38,4 @@ CREATE USER IF NOT EXISTS '$DBUSER'@'localhost' IDENTIFIED BY '$DBPWD';
 GRANT ALL ON \`$DB\`.* TO '$DBUSER'@'localhost';
 SQL
 mysql "$DB" < "$here/schema.sql"
-for f in "$here"/borrowed_*.sql; do [ -f "$f" ] && mysql "$DB" < "$f"; done
 echo "MariaDB ready: database $DB"

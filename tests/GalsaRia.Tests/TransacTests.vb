@@ -297,7 +297,7 @@ Public Class TransacTests
         Assert.DoesNotContain("2089/03", periods)
         ' The current period is listed even when it is already closed.
         Assert.Contains("2089/02", Values(t.Select_EndPeriod(New DataSet, "2089/02"), "Period", "Period"))
-        Assert.Contains("2089", t.GetYear().Rows.Cast(Of DataRow).Select(Function(r) CStr(r("DocYear"))))
+        Assert.Contains("2089", t.GetYear().Rows.Cast(Of DataRow).Select(Function(r) r("DocYear").ToString()))
         Assert.Equal(30L, t.Get_Coverage(VanNo, Item1, "2089/01", "2089/03"))
 
         Dim cash As DataTable = t.GetSalesHeaderCashByDateByStatus_("2089/01/01", "2089/02/28", "P", False).Tables("SalesHeaderCash")
