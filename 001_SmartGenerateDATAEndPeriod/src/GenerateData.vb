@@ -53,17 +53,12 @@ Public Class GenerateData
 
     ''' <summary>
     ''' Puts the counted quantity of a dtStock line on the history rows of the same customer, date
-    ''' and item. Returns the rows that match, also when they already hold that count (MariaDB
-    ''' itself reports only the rows whose value changed).
+    ''' and item. Returns the rows that match (the connection's option 2 counts matched rows, also
+    ''' those that already hold that count).
     ''' </summary>
     Public Function UpdateOrderHistory(ByVal row As DataRowView) As Integer
-        Const Match As String = " WHERE CustNo = ? AND DocDate = ? AND ItemCode = ?"
-        Dim found As Integer = WithValues(Function() Execute_Scalar_Integer("SELECT COUNT(*) FROM OrderHistory" & Match),
-                                          row("CustNo"), row("CountDate"), row("ItemCode"))
-        If found > 0 Then
-            Execute("UPDATE OrderHistory SET StockQty = ?" & Match, row("Qty"), row("CustNo"), row("CountDate"), row("ItemCode"))
-        End If
-        Return found
+        Return Execute("UPDATE OrderHistory SET StockQty = ? WHERE CustNo = ? AND DocDate = ? AND ItemCode = ?",
+                       row("Qty"), row("CustNo"), row("CountDate"), row("ItemCode"))
     End Function
 
     ''' <summary>Adds a history row for a dtStock line that matched no invoice line.</summary>
