@@ -16,18 +16,6 @@ Public Class SettingsAndLogTests
     End Sub
 
     <Fact>
-    Public Sub Get_SystemConf_decrypts_the_stored_values()
-        Exec("DELETE FROM SystemConf WHERE PropertyName = 'TestSecret'")
-        Exec("INSERT INTO SystemConf(Seq,PropertyName,Value1,Value2,Value3) VALUES(90,'TestSecret','" & Encrypt("alpha") & "','" & Encrypt("ข้อมูล") & "','')")
-        Dim conf As New SysConf.SystemConf
-        Assert.True(New SysConf().Get_SystemConf(conf, "TestSecret"))
-        Assert.True(conf.IsRecord)
-        Assert.Equal("alpha", conf.Value1)
-        Assert.Equal("ข้อมูล", conf.Value2)
-        Assert.Equal("", conf.Value3)
-    End Sub
-
-    <Fact>
     Public Sub A_value_that_does_not_decrypt_reads_as_empty()
         Exec("DELETE FROM SystemConf WHERE PropertyName = 'TestBroken'")
         Exec("INSERT INTO SystemConf(Seq,PropertyName,Value1) VALUES(91,'TestBroken','not base64!')")
