@@ -1,14 +1,5 @@
 ''' <summary>Helpers for the master-data tests (i4a).</summary>
 Friend Module MasterDataHelp
-    ''' <summary>The values of one column of the first table of a DataSet.</summary>
-    Function Col(ByVal ds As DataSet, ByVal name As String) As List(Of String)
-        Return Col(ds.Tables(0), name)
-    End Function
-
-    Function Col(ByVal t As DataTable, ByVal name As String) As List(Of String)
-        Return t.Rows.Cast(Of DataRow).Select(Function(r) Convert.ToString(r(name))).ToList()
-    End Function
-
     ''' <summary>How many UserLog rows carry this statement with the given add/edit/delete flags.</summary>
     Function Logged(ByVal cmdLike As String, ByVal created As Integer, ByVal modified As Integer, ByVal deleted As Integer) As Integer
         Return CInt(Scalar("SELECT COUNT(*) FROM UserLog WHERE CmdText LIKE '%" & cmdLike & "%' AND Created = " & created &

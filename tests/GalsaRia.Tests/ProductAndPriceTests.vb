@@ -1,11 +1,5 @@
 ''' <summary>Rows and lookups shared by the i4b tests (products, price lists, trips, shop types, documents).</summary>
 Friend Module I4bData
-    Friend Sub Run(ByVal ParamArray sqls As String())
-        For Each s As String In sqls
-            Exec(s)
-        Next
-    End Sub
-
     ''' <summary>The values of one column in the rows whose value starts with the prefix, in table order.</summary>
     Friend Function Codes(ByVal t As DataTable, ByVal col As String, Optional ByVal prefix As String = "i4b") As String()
         Return t.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(col))).Where(Function(c) c.StartsWith(prefix)).ToArray()
@@ -20,7 +14,7 @@ Public Class ProductAndPriceTests
     Public Sub New()
         Connect()
         LoginAsAdmin()
-        Run("DELETE FROM Class WHERE ClassCode = 'i4bC'", "DELETE FROM Category WHERE CategoryCode = 'i4bG'",
+        Exec("DELETE FROM Class WHERE ClassCode = 'i4bC'", "DELETE FROM Category WHERE CategoryCode = 'i4bG'",
             "INSERT INTO Class(ClassCode, ClassName) VALUES('i4bC', 'Drinks')",
             "INSERT INTO Category(CategoryCode, CategoryName, ClassCode) VALUES('i4bG', 'Soda', 'i4bC')")
     End Sub
@@ -34,7 +28,7 @@ Public Class ProductAndPriceTests
     Private Shared Sub Items(ByVal ParamArray codes As String())
         Dim p As New Product
         For Each c As String In codes
-            Run("DELETE FROM Item WHERE ItemCode = '" & c & "'", "DELETE FROM Barcode WHERE ItemCode = '" & c & "'")
+            Exec("DELETE FROM Item WHERE ItemCode = '" & c & "'", "DELETE FROM Barcode WHERE ItemCode = '" & c & "'")
             Assert.Equal(1, CInt(p.AddProduct(NewItem(c))))
         Next
     End Sub
@@ -42,7 +36,7 @@ Public Class ProductAndPriceTests
     <Fact>
     Public Sub Product_add_read_edit_approve_barcode_and_delete()
         Items("i4bP1")
-        Run("DELETE FROM Barcode WHERE ItemBarcode = 'i4b885001'")
+        Exec("DELETE FROM Barcode WHERE ItemBarcode = 'i4b885001'")
         Dim p As New Product
         Dim r As Product.ProductType = p.GetProduct("i4bP1")
         Assert.True(r.IsRecord)
@@ -81,7 +75,7 @@ Public Class ProductAndPriceTests
         Dim p As New Product
         Assert.True(p.Approved_Product("i4bL1"))
         Assert.True(p.Approved_Product("i4bL2"))
-        Run("DELETE FROM ProductGroupDetail WHERE GroupCode = 'i4bPG'", "DELETE FROM Sales WHERE SalesNo = 'i4bS'",
+        Exec("DELETE FROM ProductGroupDetail WHERE GroupCode = 'i4bPG'", "DELETE FROM Sales WHERE SalesNo = 'i4bS'",
             "DELETE FROM StockOnVan WHERE VanNo = 'i4bV'",
             "INSERT INTO ProductGroupDetail(GroupCode, ItemCode) VALUES('i4bPG', 'i4bL1')",
             "INSERT INTO Sales(SalesNo, GroupCode) VALUES('i4bS', 'i4bPG')",
@@ -108,7 +102,7 @@ Public Class ProductAndPriceTests
 
     <Fact>
     Public Sub Product_imports_report_errors_and_approval_and_export_happen_once()
-        Run("DELETE FROM Item WHERE ItemCode IN ('i4bM1', 'i4bM9')", "DELETE FROM PromItem WHERE PromCode = 'i4bM1'",
+        Exec("DELETE FROM Item WHERE ItemCode IN ('i4bM1', 'i4bM9')", "DELETE FROM PromItem WHERE PromCode = 'i4bM1'",
             "DELETE FROM PromGroupItem WHERE ItemCode = 'i4bM1'")
         Dim p As New Product
         Dim item As Product.ProductType = NewItem("i4bM1")
@@ -136,7 +130,7 @@ Public Class ProductAndPriceTests
 
         Assert.Equal(1, CInt(p.IsItem_Exist_In_OtherTable("i4bM1", "Item")))
         Assert.Equal(0, CInt(p.IsItem_Exist_In_OtherTable("i4bM1", "Item WHERE 1=1;")))
-        Run("INSERT INTO PromItem(PromType, PromCode) VALUES('FRI', 'i4bM1')", "INSERT INTO PromGroupItem(ItemCode) VALUES('i4bM1')")
+        Exec("INSERT INTO PromItem(PromType, PromCode) VALUES('FRI', 'i4bM1')", "INSERT INTO PromGroupItem(ItemCode) VALUES('i4bM1')")
         Assert.Equal(1, CInt(p.IsItem_Exist_In_PromItem("i4bM1")))
         Assert.Equal(1, CInt(p.IsItem_Exist_In_PromGroupItem("i4bM1")))
     End Sub
@@ -146,7 +140,7 @@ Public Class ProductAndPriceTests
     End Function
 
     Private Shared Sub PriceData(ByVal list As String)
-        Run("DELETE FROM GroupPrice WHERE PriceListNo = '" & list & "'", "DELETE FROM GroupPriceList WHERE PriceListNo = '" & list & "'",
+        Exec("DELETE FROM GroupPrice WHERE PriceListNo = '" & list & "'", "DELETE FROM GroupPriceList WHERE PriceListNo = '" & list & "'",
             "DELETE FROM Item WHERE ItemCode = 'i4bPLI'", "DELETE FROM UnitOfItem WHERE ItemCode = 'i4bPLI'",
             "DELETE FROM Unit WHERE UnitCode IN ('i4bPC', 'i4bBX')",
             "INSERT INTO Item(ItemCode, ItemDesc) VALUES('i4bPLI', 'Priced item')",
@@ -196,7 +190,7 @@ Public Class ProductAndPriceTests
     <Fact>
     Public Sub PriceList_rules_existence_approval_use_and_import_errors()
         PriceData("i4bPL2")
-        Run("DELETE FROM PromStep WHERE FreeItemCode1 = 'i4bPL2'", "DELETE FROM Customer WHERE CustNo = 'i4bCU1'")
+        Exec("DELETE FROM PromStep WHERE FreeItemCode1 = 'i4bPL2'", "DELETE FROM Customer WHERE CustNo = 'i4bCU1'")
         Dim pl As New PriceList
         Dim head As New PriceList.PriceListType With {.PriceListNo = "i4bPL2", .PriceListDesc = "Import"}
         Assert.True(pl.AddPriceList_Import(head))
@@ -231,7 +225,7 @@ Public Class ProductAndPriceTests
         ' A list in use by a promotion or a customer.
         Assert.False(pl.Exist_Use_By_Promotion("i4bPL2"))
         Assert.False(pl.Exist_Use_By_Customer("i4bPL2"))
-        Run("INSERT INTO PromStep(PromType, FreeItemCode1) VALUES('PPL', 'i4bPL2')", "INSERT INTO Customer(CustNo, PriceListNo) VALUES('i4bCU1', 'i4bPL2')")
+        Exec("INSERT INTO PromStep(PromType, FreeItemCode1) VALUES('PPL', 'i4bPL2')", "INSERT INTO Customer(CustNo, PriceListNo) VALUES('i4bCU1', 'i4bPL2')")
         Assert.True(pl.Exist_Use_By_Promotion("i4bPL2"))
         Assert.True(pl.Exist_Use_By_Customer("i4bPL2"))
 

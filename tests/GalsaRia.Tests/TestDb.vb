@@ -39,14 +39,25 @@ Public Module TestDb
         Return If(t.Rows.Count = 0, Nothing, t.Rows(0)(0))
     End Function
 
-    Public Sub Exec(ByVal sql As String)
+    Public Sub Exec(ByVal ParamArray sqls() As String)
         Using conn As New OdbcConnection(ConnStr)
             conn.Open()
-            Using cmd As New OdbcCommand(sql, conn)
-                cmd.ExecuteNonQuery()
-            End Using
+            For Each sql As String In sqls
+                Using cmd As New OdbcCommand(sql, conn)
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
         End Using
     End Sub
+
+    ''' <summary>The values of one column of the first table of a DataSet.</summary>
+    Public Function Col(ByVal ds As DataSet, ByVal name As String) As List(Of String)
+        Return Col(ds.Tables(0), name)
+    End Function
+
+    Public Function Col(ByVal t As DataTable, ByVal name As String) As List(Of String)
+        Return t.Rows.Cast(Of DataRow).Select(Function(r) Convert.ToString(r(name))).ToList()
+    End Function
 
     ''' <summary>Encrypts a setting the way SystemConf stores it.</summary>
     Public Function Encrypt(ByVal plain As String) As String

@@ -55,14 +55,6 @@ Public Class TransacTests
         Assert.Equal(1S, t.AddTransacDetail_OB(l))
     End Sub
 
-    Private Shared Function Col(ByVal sql As String) As List(Of String)
-        Return Query(sql).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToList()
-    End Function
-
-    Private Shared Function Values(ByVal ds As DataSet, ByVal table As String, ByVal column As String) As List(Of String)
-        Return ds.Tables(table).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(column))).ToList()
-    End Function
-
     <Fact>
     Public Sub Headers_and_lines_are_saved_read_edited_and_deleted()
         Clean("T6B-H")
@@ -142,15 +134,15 @@ Public Class TransacTests
         Assert.Equal("Soap T6B", lines.Rows(0)("ItemDesc"))
         Dim ds As New DataSet
         t.Select_OrderHeader(ds, "", "", "", True)
-        Assert.Contains("T6B-OB1", Values(ds, "OrderHeader", "OrderNo"))
-        Assert.Equal({"10", "4"}, Values(t.Select_OrderDetail(ds, "T6B-OB1"), "OrderDetail", "OrderQty"))
+        Assert.Contains("T6B-OB1", Col(ds.Tables("OrderHeader"), "OrderNo"))
+        Assert.Equal({"10", "4"}, Col(t.Select_OrderDetail(ds, "T6B-OB1").Tables("OrderDetail"), "OrderQty"))
 
         Assert.Equal("N", t.Get_OB_OrderStatus("T6B-OB1"))
         Assert.Equal(0S, t.UpdateDocStatus_OB("T6B-OB1", "P", "D"))
         Assert.Equal(1S, t.UpdateDocStatus_OB("T6B-OB1", "P", "N"))
         Assert.Equal("P", t.Get_OB_OrderStatus("T6B-OB1"))
         Assert.True(t.Update_Export_OrderHeader("T6B-OB1", 1S))
-        Assert.DoesNotContain("T6B-OB1", Values(t.Select_OrderHeader(New DataSet, "", "", "", True), "OrderHeader", "OrderNo"))
+        Assert.DoesNotContain("T6B-OB1", Col(t.Select_OrderHeader(New DataSet, "", "", "", True).Tables("OrderHeader"), "OrderNo"))
     End Sub
 
     <Fact>
@@ -171,7 +163,7 @@ Public Class TransacTests
         t.UpdateOrder_Detail_OB_TransferQtyField("T6B-OQ1", 1, 4)
         Assert.Equal(10, t.Get_OB_TransferQty("T6B-OQ1", Item1, 1))
         Assert.Equal(10, t.Get_OB_BookedQty("T6B-OQ1", Item1, 1))
-        Assert.Equal({"2"}, Values(t.Get_OB_DetailByDocNo("T6B-OQ1"), "OBDetail", "Seq"))
+        Assert.Equal({"2"}, Col(t.Get_OB_DetailByDocNo("T6B-OQ1").Tables("OBDetail"), "Seq"))
         t.UpdateOrder_Detail_OB_TransferQtyField("T6B-OQ1", 2, 4)
         Assert.True(t.Get_OB_DeliveredCompletely("T6B-OQ1"))
         Assert.Empty(t.Get_OB_DetailByDocNo("T6B-OQ1").Tables("OBDetail").Rows)
@@ -202,7 +194,7 @@ Public Class TransacTests
         Assert.Equal(0, t.Get_Return_Qty("T6B-CN1", Item1))
         Assert.Equal(1S, t.UpdateDocStatus1("T6B-CN1", "4", "P", "N"))
         Assert.Equal(24, t.Get_Return_Qty("T6B-CN1", Item1))
-        Assert.Contains("T6B-CN1", Values(t.GetRefundNo("2084/05/01", "2084/05/31", SalesNo, SalesNo), "RefundHeader", "DocNo"))
+        Assert.Contains("T6B-CN1", Col(t.GetRefundNo("2084/05/01", "2084/05/31", SalesNo, SalesNo).Tables("RefundHeader"), "DocNo"))
     End Sub
 
     Private Shared Sub SeedRefund(ByVal refundNo As String, ByVal refundDate As String)
@@ -227,7 +219,7 @@ Public Class TransacTests
         Assert.Equal(1, t.Get_ReturnType("T6BR"))
         Assert.Equal("Damaged", t.Get_ReturnType_Description("T6BR"))
         Dim ds As New DataSet
-        Assert.Equal({"24", "6"}, Values(t.Select_RefundDetail(ds, "T6B-RT1"), "RefundDetail", "RefundQty").OrderBy(Function(q) q))
+        Assert.Equal({"24", "6"}, Col(t.Select_RefundDetail(ds, "T6B-RT1").Tables("RefundDetail"), "RefundQty").OrderBy(Function(q) q))
     End Sub
 
     <Fact>
@@ -247,11 +239,11 @@ Public Class TransacTests
         Assert.False(t.Get_CN_ReturnedCompletely("T6B-PC1"))
         Assert.Equal(12, CInt(t.GetTransacDetailByDocNo_CreateFrom_CN("T6B-PC9", "4").Tables("TransacDetail").Rows(0)("ReturnedQty")))
         t.UpdateRefund_Detail_CN_TransferQtyField("T6B-PC1", 1, 12)
-        Assert.Equal({"2"}, Values(t.Get_PreCN_DetailByDocNo("T6B-PC1"), "Detail", "Seq"))
+        Assert.Equal({"2"}, Col(t.Get_PreCN_DetailByDocNo("T6B-PC1").Tables("Detail"), "Seq"))
         t.UpdateRefund_Detail_CN_TransferQtyField("T6B-PC1", 2, 6)
         Assert.True(t.Get_CN_ReturnedCompletely("T6B-PC1"))
         Assert.Empty(t.Get_PreCN_DetailByDocNo("T6B-PC1").Tables("Detail").Rows)
-        Assert.Equal({"24", "6"}, Values(t.Get_CN_DetailByDocNo_View_ALL("T6B-PC1"), "Detail", "ReturnedQty"))
+        Assert.Equal({"24", "6"}, Col(t.Get_CN_DetailByDocNo_View_ALL("T6B-PC1").Tables("Detail"), "ReturnedQty"))
     End Sub
 
     <Fact>
@@ -291,12 +283,12 @@ Public Class TransacTests
             Assert.Equal(1S, t.Insert_TransacDetail(Line(h.DocNo, "3", 1, 10)))
         Next
         Dim ds As New DataSet
-        Dim periods As List(Of String) = Values(t.Select_EndPeriod(ds), "Period", "Period")
+        Dim periods As List(Of String) = Col(t.Select_EndPeriod(ds).Tables("Period"), "Period")
         Assert.Contains("2089/01", periods)
         Assert.DoesNotContain("2089/02", periods)
         Assert.DoesNotContain("2089/03", periods)
         ' The current period is listed even when it is already closed.
-        Assert.Contains("2089/02", Values(t.Select_EndPeriod(New DataSet, "2089/02"), "Period", "Period"))
+        Assert.Contains("2089/02", Col(t.Select_EndPeriod(New DataSet, "2089/02").Tables("Period"), "Period"))
         Assert.Contains("2089", t.GetYear().Rows.Cast(Of DataRow).Select(Function(r) r("DocYear").ToString()))
         Assert.Equal(30L, t.Get_Coverage(VanNo, Item1, "2089/01", "2089/03"))
 
@@ -382,7 +374,7 @@ Public Class TransacTests
 
         ' The date-range call overwrites whatever flag the documents carry.
         Assert.Equal(2S, t.UpdateExportFlag("2092/01/01", "2092/01/31", "3", 0))
-        Assert.Equal({"0", "0"}, Col("SELECT Export FROM Transac_Header WHERE DocNo LIKE 'T6B-EF%' ORDER BY DocNo"))
+        Assert.Equal({"0", "0"}, Col(Query("SELECT Export FROM Transac_Header WHERE DocNo LIKE 'T6B-EF%' ORDER BY DocNo"), "Export"))
         Assert.False(t.HasTransac_Modified("T6B-EF1", "3", token))
         Assert.Equal(1S, t.UpdateDocStatus1("T6B-EF1", "3", "C"))
         Assert.True(t.HasTransac_Modified("T6B-EF1", "3", token))

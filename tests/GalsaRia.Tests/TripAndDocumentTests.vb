@@ -2,7 +2,7 @@ Public Class TripAndDocumentTests
     Public Sub New()
         Connect()
         LoginAsAdmin()
-        Run("DELETE FROM Branch WHERE BranchCode IN ('i4bB1', 'i4bB2')",
+        Exec("DELETE FROM Branch WHERE BranchCode IN ('i4bB1', 'i4bB2')",
             "INSERT INTO Branch(BranchCode, BranchName, CompanyID) VALUES('i4bB1', 'Branch One', 'i4bCO1'), ('i4bB2', 'Branch Two', 'i4bCO2')")
     End Sub
 
@@ -12,7 +12,7 @@ Public Class TripAndDocumentTests
 
     <Fact>
     Public Sub TripGroup_add_read_edit_lookup_and_delete()
-        Run("DELETE FROM TripGroup WHERE GroupCode = 'i4bT1'", "DELETE FROM Customer WHERE CustNo = 'i4bCU2'",
+        Exec("DELETE FROM TripGroup WHERE GroupCode = 'i4bT1'", "DELETE FROM Customer WHERE CustNo = 'i4bCU2'",
             "INSERT INTO Customer(CustNo, GroupCode) VALUES('i4bCU2', 'i4bT1')")
         Dim tg As New TripGroup
         Assert.True(tg.AddTripGroup(Group("i4bT1", "North", "i4bB1")))
@@ -39,7 +39,7 @@ Public Class TripAndDocumentTests
 
     <Fact>
     Public Sub TripGroup_rules_existence_import_errors_and_branch_security()
-        Run("DELETE FROM TripGroup WHERE GroupCode IN ('i4bT2', 'i4bT3')", "DELETE FROM EmpOfBranch WHERE EmpCode = 'i4bE'",
+        Exec("DELETE FROM TripGroup WHERE GroupCode IN ('i4bT2', 'i4bT3')", "DELETE FROM EmpOfBranch WHERE EmpCode = 'i4bE'",
             "INSERT INTO EmpOfBranch(EmpCode, BranchCode) VALUES('i4bE', 'i4bB1')")
         Dim tg As New TripGroup
         Assert.True(tg.AddTripGroup_Import(Group("i4bT2", "West", "i4bB1")))
@@ -70,7 +70,7 @@ Public Class TripAndDocumentTests
 
     <Fact>
     Public Sub TripSchedule_add_read_and_delete_visits()
-        Run("DELETE FROM TripSchedule WHERE SalesNo = 'i4bS1'", "DELETE FROM TripGroup WHERE GroupCode IN ('i4bT5', 'i4bT6')",
+        Exec("DELETE FROM TripSchedule WHERE SalesNo = 'i4bS1'", "DELETE FROM TripGroup WHERE GroupCode IN ('i4bT5', 'i4bT6')",
             "DELETE FROM TripGroupMember WHERE GroupCode = 'i4bT5'",
             "INSERT INTO TripGroup(GroupCode, GroupName) VALUES('i4bT5', 'East')", "INSERT INTO TripGroupMember(GroupCode) VALUES('i4bT5')")
         Dim ts As New TripSchedule
@@ -112,7 +112,7 @@ Public Class TripAndDocumentTests
 
     <Fact>
     Public Sub ShopType_add_read_edit_lookup_and_delete()
-        Run("DELETE FROM ShopType WHERE ShopTypeCode = 'i4bSH1'", "DELETE FROM DiscSeqHeader WHERE DiscSeq = 'i4bSH1'")
+        Exec("DELETE FROM ShopType WHERE ShopTypeCode = 'i4bSH1'", "DELETE FROM DiscSeqHeader WHERE DiscSeq = 'i4bSH1'")
         Dim st As New ShopType
         Dim rec As ShopType.ShopTypeType = Shop("i4bSH1", "Mini mart")
         Assert.Equal(1, CInt(st.AddShopType(rec)))
@@ -133,7 +133,7 @@ Public Class TripAndDocumentTests
         Dim look As DataRow = st.Lookup_Shoptype(New DataSet).Tables("ShopType").Select("ShopTypeCode = 'i4bSH1'")(0)
         Assert.Equal("", look("DiscSeq"))
         Assert.Equal(0, CInt(look("Approved")))
-        Run("INSERT INTO DiscSeqHeader(DiscSeq, DiscType, Approved) VALUES('i4bSH1', 'SH', 1)")
+        Exec("INSERT INTO DiscSeqHeader(DiscSeq, DiscType, Approved) VALUES('i4bSH1', 'SH', 1)")
         look = st.Lookup_Shoptype(New DataSet).Tables("ShopType").Select("ShopTypeCode = 'i4bSH1'")(0)
         Assert.Equal("i4bSH1", look("DiscSeq"))
         Assert.Equal(1, CInt(look("Approved")))
@@ -145,7 +145,7 @@ Public Class TripAndDocumentTests
 
     <Fact>
     Public Sub ShopType_rules_trimmed_existence_and_import_variants()
-        Run("DELETE FROM ShopType WHERE ShopTypeCode = 'i4bSH2'")
+        Exec("DELETE FROM ShopType WHERE ShopTypeCode = 'i4bSH2'")
         Dim st As New ShopType
         Assert.True(st.AddShopType_Import(Shop("i4bSH2", "Grocery")))
         Assert.False(st.AddShopType_Import(Shop("i4bSH2", "Grocery")))
@@ -166,7 +166,7 @@ Public Class TripAndDocumentTests
 
     <Fact>
     Public Sub DocumentType_add_check_update_and_import()
-        Run("DELETE FROM DocumentType WHERE DocumentTypeCode IN ('i4bD1', 'i4bD2')")
+        Exec("DELETE FROM DocumentType WHERE DocumentTypeCode IN ('i4bD1', 'i4bD2')")
         Dialogs.Shown()
         Dim dt As New DocumentType
         Dim rec As New DocumentType.DocumentTypeType With {.DocumentTypeCode = "i4bD1", .DocumentTypeName = "Invoice", .WHSRef = "W1"}
@@ -186,7 +186,7 @@ Public Class TripAndDocumentTests
     End Sub
 
     Private Shared Sub SetNumbers(ByVal toVanNo As String)
-        Run("DELETE FROM RunningNumber",
+        Exec("DELETE FROM RunningNumber",
             "INSERT INTO RunningNumber(ToVanFormat, ToVanNo, ReturnFormat, ReturnNo, TrnFormat, TrnNo, CnFormat, CnNo, AdjustFormat, AdjustNo," &
             " AdjTakeFormat, AdjTakeNo, ReceivedSuppFormat, ReceivedSuppNo, ReturnSuppFormat, ReturnSuppNo, InvoiceFormat, InvoiceNo, POFormat, PONo)" &
             " VALUES('TV00000000', '" & toVanNo & "', 'RT00000000', 'RT00000009', 'TR00000000', 'TR00000019', 'CN00000000', 'CN00000029'," &
@@ -233,7 +233,7 @@ Public Class TripAndDocumentTests
         Assert.False(dn.Exist_DocNumber_NotSet())
         SetNumbers("")
         Assert.True(dn.Exist_DocNumber_NotSet())
-        Run("UPDATE RunningNumber SET POFormat = 'PO'")
+        Exec("UPDATE RunningNumber SET POFormat = 'PO'")
         Dialogs.Shown()
         Assert.Equal("", dn.GenDocNo(DocNumber.TransactionType.CreatePO, True, 1))
         Assert.Equal({"GenDocNo"}, Dialogs.Shown())
