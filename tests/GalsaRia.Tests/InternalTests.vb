@@ -20,7 +20,7 @@ Public Class InternalTests
     End Sub
 
     Private Shared Function SalesNos(ByVal t As DataTable) As String
-        Return String.Join(",", t.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("SalesNo"))).Where(Function(s) s.StartsWith("IT-")))
+        Return String.Join(",", Codes(t, "SalesNo", "IT-"))
     End Function
 
     <Fact>

@@ -53,7 +53,7 @@ Public Class OutstandingTests
         ' The time filters read the date part of last_modified, stamped by MariaDB.
         Dim today As String = CStr(Scalar("SELECT LEFT(CURRENT_TIMESTAMP, 10)"))
         t = os.GetOutstandingBySalesByTime("OS5S", today, today).Tables("Outstanding")
-        Assert.Equal({"OS5I1", "OS5I2"}, t.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("InvNumber"))).ToArray())
+        Assert.Equal({"OS5I1", "OS5I2"}, Col(t, "InvNumber"))
         Assert.Equal(3, os.GetOutstandingByTime(today, today).Tables("Outstanding").Select("CustNo LIKE 'OS5%'").Length)
         Assert.Equal(0, os.GetOutstandingByTime("2000-01-01", "2000-01-02").Tables("Outstanding").Select("CustNo LIKE 'OS5%'").Length)
 

@@ -2,7 +2,7 @@
 Friend Module I4bData
     ''' <summary>The values of one column in the rows whose value starts with the prefix, in table order.</summary>
     Friend Function Codes(ByVal t As DataTable, ByVal col As String, Optional ByVal prefix As String = "i4b") As String()
-        Return t.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(col))).Where(Function(c) c.StartsWith(prefix)).ToArray()
+        Return TestDb.Col(t, col).Where(Function(c) c.StartsWith(prefix)).ToArray()
     End Function
 
     Friend Sub LoginAsAdmin()
