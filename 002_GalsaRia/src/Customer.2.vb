@@ -363,7 +363,7 @@ Partial Public Class Customer
         Dim data As New DataSet
         Try
             cmdText = "SELECT CustNo, CustName, RouteNo, ShopTypeCode, Contact1, Contact2, Addr1, Addr2"
-            cmdText += ", Postcode, Tumbol, AmphurCode, ProvCode, Phone, Status, PayType, Term, Limit, Balance"
+            cmdText += ", Postcode, Tumbol, AmphurCode, ProvCode, Phone, Status, PayType, Term, Customer.Limit, Balance"
             cmdText += ", AvgSale, AvgItem"
             cmdText += ", OneTime, Email, Latitude, Longtitude"
             cmdText += ", BusinessType, Value1, Value2, Value3"
@@ -387,7 +387,7 @@ Partial Public Class Customer
         Dim data As New DataTable("Customer")
         Try
             cmdText = "SELECT CustNo, CustName, GroupCode, ShopTypeCode, Contact1, Contact2, Addr1, Addr2"
-            cmdText += ", Postcode, Tumbol, AmphurCode, ProvCode, Phone, Status, PayType, Term, Limit, Balance"
+            cmdText += ", Postcode, Tumbol, AmphurCode, ProvCode, Phone, Status, PayType, Term, Customer.Limit, Balance"
             cmdText += ", AvgSale, AvgItem"
             cmdText += ", OneTime, Email, Latitude, Longtitude"
             cmdText += ", BusinessType, Value1, Value2, Value3"
@@ -443,7 +443,7 @@ Partial Public Class Customer
         Try
             ' PriceListNo is read from the Customer table here, while GetCustomerListAll reads it
             ' from CustomerPromotion.
-            cmdText = " SELECT CustNo, CustName, PayType, Term, Limit, Balance, PriceListNo, ShopTypeCode, ProvCode, AmphurCode, AreaCode, OneTime, Status FROM Customer WHERE GroupCode = " & CSQ(iGroupCode) & " ORDER BY CustNo"
+            cmdText = " SELECT CustNo, CustName, PayType, Term, Customer.Limit, Balance, PriceListNo, ShopTypeCode, ProvCode, AmphurCode, AreaCode, OneTime, Status FROM Customer WHERE GroupCode = " & CSQ(iGroupCode) & " ORDER BY CustNo"
             Fill_DataSet(data, "Customer")
 
         Catch ex As Exception
@@ -460,7 +460,7 @@ Partial Public Class Customer
     Public Function GetCustomerListByRouteNoByShopType(ByVal iRouteNo As String, ByVal iShopType As String) As DataSet
         Dim data As New DataSet
         Try
-            cmdText = " SELECT CustNo, CustName, PayType, Term, Limit, Balance, PriceListNo, ShopTypeCode, ProvCode, AmphurCode, AreaCode"
+            cmdText = " SELECT CustNo, CustName, PayType, Term, Customer.Limit, Balance, PriceListNo, ShopTypeCode, ProvCode, AmphurCode, AreaCode"
             cmdText += ", OneTime, Status"
             cmdText += " FROM Customer"
             cmdText += " WHERE CustNo in (SELECT CustNo FROM CustomerRoute WHERE RouteNo = " & CSQ(iRouteNo) & ")"
@@ -483,7 +483,7 @@ Partial Public Class Customer
         Dim data As New DataSet
         Try
             cmdText = "SELECT CustNo, CustName, RouteNo, ShopTypeCode, Contact1, Contact2, Addr1, Addr2"
-            cmdText += ", Postcode, Tumbol, AmphurCode, ProvCode, Phone, Status, PayType, Term, Limit, Balance"
+            cmdText += ", Postcode, Tumbol, AmphurCode, ProvCode, Phone, Status, PayType, Term, Customer.Limit, Balance"
             cmdText += ", AvgSale, AvgItem"
             cmdText += ", OneTime, AreaCode, Email, Latitude, Longtitude"
             cmdText += " FROM Customer"
@@ -507,7 +507,7 @@ Partial Public Class Customer
         Dim data As New DataSet
         Try
             cmdText = "SELECT CustNo, CustName, RouteNo, ShopTypeCode, Contact1, Contact2, Addr1, Addr2"
-            cmdText += ", Postcode, Tumbol, AmphurCode, ProvCode, Phone, Status, PayType, Term, Limit, Balance"
+            cmdText += ", Postcode, Tumbol, AmphurCode, ProvCode, Phone, Status, PayType, Term, Customer.Limit, Balance"
             cmdText += ", AvgSale, AvgItem"
             cmdText += ", OneTime, AreaCode, Email, Latitude, Longtitude"
             cmdText += " FROM Customer"
@@ -531,7 +531,7 @@ Partial Public Class Customer
         Dim data As New DataSet
         Try
             cmdText = "SELECT CustNo, CustName, GroupCode, ShopTypeCode, Contact1, Contact2, Addr1, Addr2"
-            cmdText += ", Postcode, Tumbol, AmphurCode, ProvCode, Phone, Status, PayType, Term, Limit, Balance"
+            cmdText += ", Postcode, Tumbol, AmphurCode, ProvCode, Phone, Status, PayType, Term, Customer.Limit, Balance"
             cmdText += ", AvgSale, AvgItem"
             cmdText += ", OneTime, AreaCode, Email, Latitude, Longtitude"
             cmdText += " FROM Customer"
@@ -556,7 +556,7 @@ Partial Public Class Customer
     Public Function GetOneTimeCode(ByVal iSalesNo As String) As String
         Try
             cmdText = "SELECT CustNo, CustName, GroupCode, ShopTypeCode, Contact1, Contact2, Addr1, Addr2"
-            cmdText += ", Postcode, Tumbol, AmphurCode, ProvCode, Phone, Status, PayType, Term, Limit, Balance"
+            cmdText += ", Postcode, Tumbol, AmphurCode, ProvCode, Phone, Status, PayType, Term, Customer.Limit, Balance"
             cmdText += ", AvgSale, AvgItem"
             cmdText += ", OneTime, AreaCode, Email, Latitude, Longtitude"
             cmdText += " FROM Customer"

@@ -205,6 +205,19 @@ Partial Public Class Customer
         End Try
     End Sub
     ''' <summary>
+    ''' The prefix-style address for the MySQL ODBC driver, where + adds numbers: the same parts
+    ''' joined with CONCAT, which is NULL when a part is NULL, as + is. iMatch ties the subqueries'
+    ''' row C1 to the address row C.
+    ''' </summary>
+    Private Function PrefixAddress_MySQL(ByVal iTable As String, ByVal iBangkok As Boolean, ByVal iMatch As String) As String
+        Dim prefix() As String = If(iBangkok, {" แขวง", " เขต", " "}, {" ต.", " อ.", " จ."})
+        Return "select CONCAT(Addr1, ' ', Addr2, (select CONCAT('" & prefix(0) & "', tumbol) from " & iTable & " C1 WHERE " & iMatch & " AND C1.tumbol <> '')" & _
+            ", (select CONCAT('" & prefix(1) & "', A.amphurDesc) from " & iTable & " C1 LEFT OUTER JOIN Amphur A ON C1.AmphurCode = A.AmphurCode WHERE " & iMatch & " AND C1.AmphurCode <> '')" & _
+            ", (select CONCAT('" & prefix(2) & "', P.ProvDesc) from " & iTable & " C1 LEFT OUTER JOIN Province P ON C1.ProvCode = P.ProvCode WHERE " & iMatch & " AND C1.ProvCode <> '')" & _
+            ", ' ', C.PostCode) AS Address1 from " & iTable & " C "
+    End Function
+
+    ''' <summary>
     ''' Any error, including a null argument at Trim, returns "" without a message.
     ''' </summary>
     Public Function GetCustomerAddress_by_Customer_Shipping(ByVal iCustNo As String, ByVal iShippingNo As String) As String
@@ -221,30 +234,38 @@ Partial Public Class Customer
                 If GetSettingPrintAddress("Use_PrintPrefixAddress") = "1" Then
                     ' The prefix style comes from the customer's own province in the Customer
                     ' table, even when the printed address is a shipping branch.
-                    If xIsBangkok Then
-                        cmdText = "select (Addr1 + ' ' + Addr2 + (select ' แขวง' + tumbol from CustomerAddress C1 WHERE C1.CustNO=C.CustNO AND C1.tumbol <> '')" & _
+                    If DB_DRIVER = "MySQL ODBC" Then
+                        cmdText = PrefixAddress_MySQL("CustomerAddress", xIsBangkok, "C1.CustNO=C.CustNO AND C1.BranchNo=C.BranchNo")
+                    ElseIf xIsBangkok Then
+                        cmdText = "select (Addr1 + ' ' + Addr2 + (select ' แขวง' + tumbol from CustomerAddress C1 WHERE C1.CustNO=C.CustNO AND C1.BranchNo=C.BranchNo AND C1.tumbol <> '')" & _
                         " + (select ' เขต' + A.amphurDesc from CustomerAddress C1 LEFT OUTER JOIN Amphur A " & _
-                        "ON C1.AmphurCode = A.AmphurCode WHERE C1.CustNO=C.CustNO AND C1.AmphurCode <> '')" & _
+                        "ON C1.AmphurCode = A.AmphurCode WHERE C1.CustNO=C.CustNO AND C1.BranchNo=C.BranchNo AND C1.AmphurCode <> '')" & _
                         " + (select ' ' + P.ProvDesc from CustomerAddress C1 LEFT OUTER JOIN Province P ON " & _
-                        "C1.ProvCode = P.ProvCode WHERE C1.CustNO=C.CustNO AND  C1.ProvCode <> '') + ' ' + " & _
+                        "C1.ProvCode = P.ProvCode WHERE C1.CustNO=C.CustNO AND C1.BranchNo=C.BranchNo AND  C1.ProvCode <> '') + ' ' + " & _
                         "C.PostCode) AS Address1 from CustomerAddress C "
                     Else
                         cmdText = "select (Addr1 + ' ' + Addr2 + (select ' ต.' + tumbol from CustomerAddress C1" & _
-                        " WHERE C1.CustNO=C.CustNO AND C1.tumbol <> '') + (select ' อ.' + A.amphurDesc from CustomerAddress C1" & _
-                        " LEFT OUTER JOIN Amphur A ON C1.AmphurCode = A.AmphurCode WHERE C1.CustNO=C.CustNO " & _
+                        " WHERE C1.CustNO=C.CustNO AND C1.BranchNo=C.BranchNo AND C1.tumbol <> '') + (select ' อ.' + A.amphurDesc from CustomerAddress C1" & _
+                        " LEFT OUTER JOIN Amphur A ON C1.AmphurCode = A.AmphurCode WHERE C1.CustNO=C.CustNO AND C1.BranchNo=C.BranchNo " & _
                         "AND C1.AmphurCode <> '') + (select ' จ.' + P.ProvDesc from CustomerAddress C1 LEFT OUTER JOIN " & _
-                        "Province P ON C1.ProvCode = P.ProvCode WHERE C1.CustNO=C.CustNO AND  C1.ProvCode <> '')" & _
+                        "Province P ON C1.ProvCode = P.ProvCode WHERE C1.CustNO=C.CustNO AND C1.BranchNo=C.BranchNo AND  C1.ProvCode <> '')" & _
                         " + ' ' + C.PostCode) AS Address1 from CustomerAddress C "
                     End If
 
                 Else
-                    cmdText = " SELECT (C.Addr1+' '+C.Addr2+' '+A.AmphurDesc+' '+P.ProvDesc+' '+C.Postcode) "
+                    If DB_DRIVER = "MySQL ODBC" Then
+                        cmdText = " SELECT CONCAT(C.Addr1,' ',C.Addr2,' ',A.AmphurDesc,' ',P.ProvDesc,' ',C.Postcode) "
+                    Else
+                        cmdText = " SELECT (C.Addr1+' '+C.Addr2+' '+A.AmphurDesc+' '+P.ProvDesc+' '+C.Postcode) "
+                    End If
                     cmdText += " FROM CustomerAddress C "
                     ' This join matches on AmphurCode alone. GetAddress and the list views also
                     ' require the Amphur to belong to the customer's province.
                     cmdText += " LEFT OUTER JOIN Amphur A ON C.AmphurCode = A.AmphurCode "
                     cmdText += " LEFT OUTER JOIN Province P ON C.ProvCode = P.ProvCode "
                 End If
+            ElseIf DB_DRIVER = "MySQL ODBC" Then
+                cmdText = " SELECT CONCAT(C.Addr1,' ',C.Addr2) FROM CustomerAddress C "
             Else
                 cmdText = " SELECT (C.Addr1+' '+C.Addr2) FROM CustomerAddress C "
             End If
@@ -271,7 +292,9 @@ Partial Public Class Customer
         Try
             If GetSettingPrintAddress("Use_Print_Amphur_Province") = "1" Then
                 If GetSettingPrintAddress("Use_PrintPrefixAddress") = "1" Then
-                    If xIsBangkok Then
+                    If DB_DRIVER = "MySQL ODBC" Then
+                        cmdText = PrefixAddress_MySQL("Customer", xIsBangkok, "C1.CustNO=C.CustNO")
+                    ElseIf xIsBangkok Then
                         cmdText = "select (Addr1 + ' ' + Addr2 + (select ' แขวง' + tumbol from Customer C1 WHERE C1.CustNO=C.CustNO AND C1.tumbol <> '')" & _
                         " + (select ' เขต' + A.amphurDesc from Customer C1 LEFT OUTER JOIN Amphur A " & _
                         "ON C1.AmphurCode = A.AmphurCode WHERE C1.CustNO=C.CustNO AND C1.AmphurCode <> '')" & _
@@ -287,11 +310,17 @@ Partial Public Class Customer
                         " + ' ' + C.PostCode) AS Address1 from Customer C "
                     End If
                 Else
-                    cmdText = " SELECT (C.Addr1+' '+C.Addr2+' '+A.AmphurDesc+' '+P.ProvDesc+' '+C.Postcode) "
+                    If DB_DRIVER = "MySQL ODBC" Then
+                        cmdText = " SELECT CONCAT(C.Addr1,' ',C.Addr2,' ',A.AmphurDesc,' ',P.ProvDesc,' ',C.Postcode) "
+                    Else
+                        cmdText = " SELECT (C.Addr1+' '+C.Addr2+' '+A.AmphurDesc+' '+P.ProvDesc+' '+C.Postcode) "
+                    End If
                     cmdText += " FROM Customer C "
                     cmdText += " LEFT OUTER JOIN Amphur A ON C.AmphurCode = A.AmphurCode "
                     cmdText += " LEFT OUTER JOIN Province P ON C.ProvCode = P.ProvCode "
                 End If
+            ElseIf DB_DRIVER = "MySQL ODBC" Then
+                cmdText = " SELECT CONCAT(C.Addr1,' ',C.Addr2) FROM Customer C "
             Else
                 cmdText = " SELECT (C.Addr1+' '+C.Addr2) FROM Customer C "
             End If
@@ -312,7 +341,11 @@ Partial Public Class Customer
         Dim rtnAddress As String = ""
 
         Try
-            cmdText = " SELECT (C.Addr1 + ' ' + C.Addr2 + ' ' + C.Tumbol + ' ' + A.AmphurDesc + ' ' + P.ProvDesc + ' ' + C.Postcode) AS Address"
+            If DB_DRIVER = "MySQL ODBC" Then
+                cmdText = " SELECT CONCAT(C.Addr1, ' ', C.Addr2, ' ', C.Tumbol, ' ', A.AmphurDesc, ' ', P.ProvDesc, ' ', C.Postcode) AS Address"
+            Else
+                cmdText = " SELECT (C.Addr1 + ' ' + C.Addr2 + ' ' + C.Tumbol + ' ' + A.AmphurDesc + ' ' + P.ProvDesc + ' ' + C.Postcode) AS Address"
+            End If
             cmdText += " FROM Customer C"
             cmdText += " LEFT OUTER JOIN Amphur A ON C.AmphurCode = A.AmphurCode"
             cmdText += " AND C.ProvCode = A.ProvCode"

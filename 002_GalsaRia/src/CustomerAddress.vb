@@ -284,7 +284,11 @@ Public Class CustomerAddress
             cmdText = " SELECT C.CustNo, C.BranchNo, C.BranchName, C.AmphurCode, C.ProvCode"
             ' The parts are joined with +. Under SQL Server's default null handling, a single NULL
             ' part makes the whole Address NULL, and an unmatched Amphur join does the same.
-            cmdText += " ,(C.Addr1 + ' ' + C.Addr2 + ' ' + C.Tumbol + ' ' + A.AmphurDesc + ' ' + P.ProvDesc + ' ' + C.Postcode) AS Address"
+            If DB_DRIVER = "MySQL ODBC" Then
+                cmdText += " ,CONCAT(C.Addr1, ' ', C.Addr2, ' ', C.Tumbol, ' ', A.AmphurDesc, ' ', P.ProvDesc, ' ', C.Postcode) AS Address"
+            Else
+                cmdText += " ,(C.Addr1 + ' ' + C.Addr2 + ' ' + C.Tumbol + ' ' + A.AmphurDesc + ' ' + P.ProvDesc + ' ' + C.Postcode) AS Address"
+            End If
             cmdText += " ,C.Phone"
             cmdText += " FROM CustomerAddress C"
             cmdText += " LEFT OUTER JOIN Amphur A ON C.AmphurCode = A.AmphurCode"
@@ -440,7 +444,11 @@ Public Class CustomerAddress
         Dim Result As String = ""
 
         Try
-            cmdText = "SELECT (Addr1 + ' ' + Addr2  + ' ' + Addr3 + ' ' + Postcode)as Addr"
+            If DB_DRIVER = "MySQL ODBC" Then
+                cmdText = "SELECT CONCAT(Addr1, ' ', Addr2, ' ', Addr3, ' ', Postcode) as Addr"
+            Else
+                cmdText = "SELECT (Addr1 + ' ' + Addr2  + ' ' + Addr3 + ' ' + Postcode)as Addr"
+            End If
             cmdText += " FROM CustomerAddress"
             cmdText += " WHERE CustNo = " & CSQ(iCustNo)
             cmdText += " AND BranchNo = " & CSQ(iBranchNo)

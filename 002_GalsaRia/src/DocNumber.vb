@@ -177,7 +177,7 @@ Public Class DocNumber
                         DocNo = myLRDS & Format((CDbl(myRight) - number), StrDup(10 - (pos - 1), "0"))
                     End If
                 Else
-                    DocNo = myLRDS & StrDup(10 - pos, "0") & CStr(number)
+                    DocNo = Left(myFormat, pos - 1) & StrDup(10 - pos, "0") & CStr(number)
                 End If
             End If
         Catch x As Exception

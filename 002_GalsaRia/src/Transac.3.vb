@@ -101,7 +101,7 @@ Partial Public Class Transac
     Function GetTransac(ByVal iPeriod As String, ByVal iVanNo As String, ByVal iItemCode As String) As DataSet
         Dim dsData As New DataSet
         Try
-            cmdText = "SELECT Transac_Header.DocDate, Transac_Header.VanNo, Transac_Detail.ItemCode, Left([DocDate],7) AS DocPeriod, Transac_Detail.TransacType, Transac_Header.DocNo, Transac_Detail.RTypeCode, Transac_Detail.Cost, Transac_Detail.Qty"
+            cmdText = "SELECT Transac_Header.DocDate, Transac_Header.VanNo, Transac_Detail.ItemCode, Left(DocDate,7) AS DocPeriod, Transac_Detail.TransacType, Transac_Header.DocNo, Transac_Detail.RTypeCode, Transac_Detail.Cost, Transac_Detail.Qty"
             cmdText += " FROM Transac_Header"
             ' A document is identified by DocNo and TransacType together, the same pair used by
             ' the delete and edit filters. Joining on DocNo alone would mix lines from other
@@ -112,7 +112,7 @@ Partial Public Class Transac
             ' The period is compared as text against the first seven characters of DocDate. It
             ' only works if iPeriod uses the same leading format as the stored DocDate. The strict
             ' ">" leaves out the given period itself.
-            cmdText += " AND Left([DocDate],7)> " & CSQ(iPeriod)
+            cmdText += " AND Left(DocDate,7)> " & CSQ(iPeriod)
             ' Headers with DocStatus 'C' are left out, whatever the period.
             cmdText += " AND Transac_Header.DocStatus <> 'C'"
             cmdText += " ORDER BY Transac_Header.DocDate, Transac_Header.VanNo, Transac_Detail.ItemCode, Transac_Detail.TransacType, Transac_Header.DocNo"

@@ -187,9 +187,9 @@ Partial Public Class Transac
     Public Function UpdateDocStatus1(ByVal iDocNo As String, ByVal iDocType As String, ByVal iStatus As String, ByVal xOldStatus As String) As Int16
 
         Try
-            ' Only documents currently in status 'N' are updated, as in UpdateDocStatus_ToCancel.
+            ' Only documents currently in status xOldStatus are updated.
             cmdText = "UPDATE Transac_Header SET DocStatus = " & CSQ(iStatus) & " WHERE DocNo = " & CSQ(iDocNo) _
-                    & " AND TransacType = " & CSQ(iDocType) & " AND DocStatus = 'N'"
+                    & " AND TransacType = " & CSQ(iDocType) & " AND DocStatus = " & CSQ(xOldStatus)
             recordAffect = Execute_NonQuery()
             If recordAffect > 0 Then
                 LANRERO.Save_Log(LANRERO.CurrentTask, "", cmdText, 0, 0, 1, 0, 0)
@@ -387,7 +387,7 @@ Partial Public Class Transac
 
         Try
             ' The first seven characters of a yyyy/mm/dd DocDate give the year and month.
-            cmdText = "SELECT Left([Transac_Header].[DocDate],7) AS DocYear"
+            cmdText = "SELECT Left(Transac_Header.DocDate,7) AS DocYear"
             cmdText &= " FROM Transac_Header"
             ' Cancelled ('C') and 'N' documents, and those already closed (EndPeriod not 0), are
             ' left out of the open periods.
@@ -434,15 +434,43 @@ Partial Public Class Transac
 
     End Function
 
+    ''' <summary>
+    ''' Sets the statement of the period readers: invoice lines (TransacType '3', cancelled
+    ''' documents left out) whose DocDate year and month ("yyyy/mm", as GetPeriod reads it) lie
+    ''' between the two given, summed per item or per period, and with a route only those of its
+    ''' salesmen. The route and the year-months are bound to the shared command as ODBC parameters,
+    ''' which the caller clears.
+    ''' </summary>
+    Private Sub Set_SalesTransacByPeriod(ByVal iByItem As Boolean, ByVal iRouteNo As String, ByVal iFromYearMonth As String, ByVal iToYearMonth As String)
+        Dim xByRoute As Boolean = iRouteNo IsNot Nothing
+        Dim xKey As String = If(xByRoute, "r.RouteNo, ", "") & If(iByItem, "td.ItemCode, td.IsFree, i.ItemDesc, i.PackSize, i.UnitName", "Left(th.DocDate,7)")
+        cmdText = "SELECT " & xKey & If(iByItem, "", " AS DocPeriod") & ", Sum(td.Qty) AS SumQty, Sum(td.NetAmount) AS SumNetAmount"
+        cmdText &= ", Sum(td.ItemDisc + td.AvgGroupDisc + td.AvgCustDisc + td.AvgShopTypeDisc + td.AvgDiscPer + td.AvgDiscBaht) AS SumDiscount"
+        cmdText &= " FROM Transac_Detail td"
+        cmdText &= " INNER JOIN Transac_Header th ON (td.DocNo = th.DocNo AND td.TransacType = th.TransacType)"
+        If xByRoute Then cmdText &= " INNER JOIN RouteInfo r ON (th.SalesNo = r.SalesNo)"
+        If iByItem Then cmdText &= " INNER JOIN Item i ON (td.ItemCode = i.ItemCode)"
+        cmdText &= " WHERE td.TransacType = '3' AND th.DocStatus <> 'C'"
+        If xByRoute Then cmdText &= " AND r.RouteNo = ?"
+        cmdText &= " AND Left(th.DocDate,7) Between ? AND ?"
+        cmdText &= " GROUP BY " & xKey & " ORDER BY " & xKey
+        For Each xValue As String In If(xByRoute, {iRouteNo, iFromYearMonth, iToYearMonth}, {iFromYearMonth, iToYearMonth})
+            ODBC_Command.Parameters.AddWithValue("", xValue)
+        Next
+    End Sub
+
     Public Function GetTotalItemByPeriod(ByVal iFromYearMonth As String, ByVal iToYearMonth As String) As DataSet
 
         Try
+            Set_SalesTransacByPeriod(True, Nothing, iFromYearMonth, iToYearMonth)
             Dim xDataSet As New DataSet
             Call Fill_DataSet(xDataSet, "SalesTransac")
             Return xDataSet
         Catch ex As Exception
             MessageBox.Show("Could not read SalesTransac data!" & vbNewLine & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return Nothing
+        Finally
+            ODBC_Command.Parameters.Clear()
         End Try
 
     End Function
@@ -450,12 +478,15 @@ Partial Public Class Transac
     Public Function GetTotalItemByRouteByPeriod(ByVal iRouteNo As String, ByVal iFromYearMonth As String, ByVal iToYearMonth As String) As DataSet
 
         Try
+            Set_SalesTransacByPeriod(True, iRouteNo, iFromYearMonth, iToYearMonth)
             Dim xDataSet As New DataSet
             Call Fill_DataSet(xDataSet, "SalesTransac")
             Return xDataSet
         Catch ex As Exception
             MessageBox.Show("Could not read SalesTransac data!" & vbNewLine & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return Nothing
+        Finally
+            ODBC_Command.Parameters.Clear()
         End Try
 
     End Function
@@ -463,12 +494,15 @@ Partial Public Class Transac
     Public Function GetSummarySalesTransacByPeriod(ByVal iFromYearMonth As String, ByVal iToYearMonth As String) As DataSet
 
         Try
+            Set_SalesTransacByPeriod(False, Nothing, iFromYearMonth, iToYearMonth)
             Dim xDataSet As New DataSet
             Call Fill_DataSet(xDataSet, "SalesTransac")
             Return xDataSet
         Catch ex As Exception
             MessageBox.Show("Could not read SalesTransac data!" & vbNewLine & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return Nothing
+        Finally
+            ODBC_Command.Parameters.Clear()
         End Try
 
     End Function
@@ -476,12 +510,15 @@ Partial Public Class Transac
     Public Function GetSummarySalesTransacByRouteByPeriod(ByVal iRouteNo As String, ByVal iFromYearMonth As String, ByVal iToYearMonth As String) As DataSet
 
         Try
+            Set_SalesTransacByPeriod(False, iRouteNo, iFromYearMonth, iToYearMonth)
             Dim xDataSet As New DataSet
             Call Fill_DataSet(xDataSet, "SalesTransac")
             Return xDataSet
         Catch ex As Exception
             MessageBox.Show("Could not read SalesTransac data!" & vbNewLine & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return Nothing
+        Finally
+            ODBC_Command.Parameters.Clear()
         End Try
 
     End Function
@@ -489,7 +526,7 @@ Partial Public Class Transac
     Public Function GetRequisitionQty(ByVal iSalesNo As String, ByVal iLastLoadDate As String) As Integer
 
         Try
-            cmdText = "SELECT d.Qty FROM Transac_Header h INNER JOIN Transac_Detail d ON (h.DocNo = d.DocNo AND h.TransacType = d.TransacType)" _
+            cmdText = "SELECT SUM(d.Qty) FROM Transac_Header h INNER JOIN Transac_Detail d ON (h.DocNo = d.DocNo AND h.TransacType = d.TransacType)" _
                 & " WHERE h.TransacType = '1' AND h.SalesNo = " & CSQ(iSalesNo) & " AND h.Date1 = " & CSQ(iLastLoadDate) & " AND h.UpdateStk = 1"
 
             Return Execute_Scalar_Integer()

@@ -128,7 +128,14 @@ Public Class TripSchedule
     End Function
     Public Function GetTripSchedule(ByVal iSalesNo As String, ByVal iGroupCode As String) As DataTable
         Try
-            cmdText = "SELECT SalesNo, GroupCode , VisitDate, CONVERT(VARCHAR(10), CAST(VisitDate AS DATETIME), 103) As VisitDateDisplay FROM TripSchedule WHERE SalesNo = " & CSQ(iSalesNo) & " AND GroupCode = " & CSQ(iGroupCode) & " ORDER BY VisitDate"
+            cmdText = "SELECT SalesNo, GroupCode , VisitDate"
+            Select Case DB_DRIVER
+                Case "MySQL ODBC"
+                    cmdText = cmdText & ", concat(substring(VisitDate,9,2) ,'/' , substring(VisitDate,6,2) ,'/', substring(VisitDate,1,4)) As VisitDateDisplay"
+                Case Else
+                    cmdText = cmdText & ", CONVERT(VARCHAR(10), CAST(VisitDate AS DATETIME), 103) As VisitDateDisplay"
+            End Select
+            cmdText = cmdText & " FROM TripSchedule WHERE SalesNo = " & CSQ(iSalesNo) & " AND GroupCode = " & CSQ(iGroupCode) & " ORDER BY VisitDate"
             Dim tblTripSchedule As New DataTable("TripSchedule")
             Fill_DataTable(tblTripSchedule, "TripSchedule")
             GetTripSchedule = tblTripSchedule

@@ -265,4 +265,79 @@ Public Class CustomerTests
         Assert.True(dummy.Update_DummyCustomer_OB_Transactoin(rec))
         Assert.Equal("CU5REAL", Scalar("SELECT CustNo FROM OrderHeader WHERE OrderNo = 'CU5ORD'"))
     End Sub
+
+    <Fact>
+    Public Sub Customer_reads_by_name_group_route_and_one_time_carry_the_credit_limit()
+        Dim rec As Customer.CustomerType = NewCustomer("CU5LM")
+        rec.GroupCode = "CU5LG" : rec.ShopTypeCode = "CU5LS" : rec.OneTime = 1
+        Dim cust As New Customer
+        cust.AddCustomer(rec)
+        Exec("UPDATE Customer SET RouteNo = 'CU5LR' WHERE CustNo = 'CU5LM'", "DELETE FROM CustomerRoute WHERE CustNo = 'CU5LM'",
+            "INSERT INTO CustomerRoute(CustNo, RouteNo) VALUES('CU5LM', 'CU5LR')", "DELETE FROM RouteInfo WHERE RouteNo = 'CU5LR'",
+            "INSERT INTO RouteInfo(RouteNo, SalesNo) VALUES('CU5LR', 'CU5LSALES')")
+        Dialogs.Shown()
+        For Each t As DataTable In {cust.GetCustomerByCustName("Shop CU5LM").Tables(0), cust.GetCustomerByTripGroup("CU5LG"),
+                                    cust.GetCustomerListByTripGroup_("CU5LG").Tables(0), cust.GetCustomerListByRouteNoByShopType("CU5LR", "CU5LS").Tables(0),
+                                    cust.GetCustomerByRouteNoByShopType("CU5LR", "CU5LS").Tables(0), cust.GetCustomerByBetweenRouteNo("CU5LR", "CU5LR").Tables(0),
+                                    cust.GetCustomerAll().Tables(0)}
+            Assert.Equal(5000.0, CDbl(t.Select("CustNo = 'CU5LM'").Single()("Limit")))
+        Next
+        Assert.Equal("CU5LM", cust.GetOneTimeCode("CU5LSALES"))
+        Assert.Empty(Dialogs.Shown())
+    End Sub
+
+    ''' <summary>Sets the two SystemConf switches of the printed address.</summary>
+    Private Shared Sub PrintAddress(ByVal amphurProvince As String, ByVal prefix As String)
+        Exec("DELETE FROM SystemConf WHERE PropertyName IN ('Use_Print_Amphur_Province', 'Use_PrintPrefixAddress')",
+            "INSERT INTO SystemConf(Seq, PropertyName, Value1) VALUES(95, 'Use_Print_Amphur_Province', '" & amphurProvince & "'), (95, 'Use_PrintPrefixAddress', '" & prefix & "')")
+    End Sub
+
+    ''' <summary>A customer in province CU5AP and amphur CU5AA, with its address as branch 01.</summary>
+    Private Shared Function AddressedCustomer(ByVal no As String) As Customer
+        Exec("DELETE FROM Province WHERE ProvCode = 'CU5AP'", "INSERT INTO Province(ProvCode, ProvDesc) VALUES('CU5AP', 'Prov Five')",
+            "DELETE FROM Amphur WHERE AmphurCode = 'CU5AA'", "INSERT INTO Amphur(AmphurCode, ProvCode, AmphurDesc) VALUES('CU5AA', 'CU5AP', 'Amphur Five')",
+            "DELETE FROM CustomerAddress WHERE CustNo = '" & no & "'")
+        Dim rec As Customer.CustomerType = NewCustomer(no)
+        rec.Addr1 = "99/1 Sukhumvit Rd" : rec.Addr2 = "Soi 2" : rec.Tumbol = "Khlong Tan"
+        rec.AmphurCode = "CU5AA" : rec.ProvCode = "CU5AP" : rec.Postcode = "10110"
+        Dim cust As New Customer
+        cust.AddCustomer(rec)
+        Assert.True(New CustomerAddress().SaveCustomerAddress(New CustomerAddress.AddrType With {.CustNo = no, .BranchNo = "01",
+            .Addr1 = rec.Addr1, .Addr2 = rec.Addr2, .Tumbol = rec.Tumbol, .AmphurCode = "CU5AA", .ProvCode = "CU5AP", .Postcode = "10110"}))
+        Return cust
+    End Function
+
+    <Fact>
+    Public Sub Addresses_are_joined_as_text_in_words()
+        Dim cust As Customer = AddressedCustomer("CU5CA")
+        Dim addr As New CustomerAddress
+        Const Full As String = "99/1 Sukhumvit Rd Soi 2 Khlong Tan Amphur Five Prov Five 10110"
+        Assert.Equal(Full, cust.GetAddress("CU5CA"))
+        Assert.Equal(Full, addr.SelectCustomerAddress_Show(New DataSet, "CU5CA").Tables(0).Rows(0)("Address"))
+        Exec("UPDATE CustomerAddress SET Addr3 = 'Bangkok' WHERE CustNo = 'CU5CA'")
+        Assert.Equal("99/1 Sukhumvit Rd Soi 2 Bangkok 10110", addr.GetAddrByCustByBranch("CU5CA", "01"))
+        Try
+            For Each mode As String() In {({"0", "0", "99/1 Sukhumvit Rd Soi 2"}), ({"1", "0", "99/1 Sukhumvit Rd Soi 2 Amphur Five Prov Five 10110"}),
+                                          ({"1", "1", "99/1 Sukhumvit Rd Soi 2 ต.Khlong Tan อ.Amphur Five จ.Prov Five 10110"})}
+                PrintAddress(mode(0), mode(1))
+                Assert.Equal(mode(2), cust.GetCustomerAddress_by_Customer("CU5CA"))
+                Assert.Equal(mode(2), cust.GetCustomerAddress_by_Customer_Shipping("CU5CA", "01"))
+            Next
+        Finally
+            PrintAddress("0", "0")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub A_shipping_address_in_prefix_style_takes_the_parts_of_its_own_branch()
+        Dim cust As Customer = AddressedCustomer("CU5SH")
+        Exec("INSERT INTO CustomerAddress(CustNo, BranchNo, Addr1, Addr2, Tumbol, AmphurCode, ProvCode, Postcode)" &
+            " VALUES('CU5SH', '02', '7 Rama 4', 'Soi 9', 'Bang Rak', 'CU5AA', 'CU5AP', '10500')")
+        Try
+            PrintAddress("1", "1")
+            Assert.Equal("7 Rama 4 Soi 9 ต.Bang Rak อ.Amphur Five จ.Prov Five 10500", cust.GetCustomerAddress_by_Customer_Shipping("CU5SH", "02"))
+        Finally
+            PrintAddress("0", "0")
+        End Try
+    End Sub
 End Class

@@ -379,4 +379,59 @@ Public Class TransacTests
         Assert.Equal(1S, t.UpdateDocStatus1("T6B-EF1", "3", "C"))
         Assert.True(t.HasTransac_Modified("T6B-EF1", "3", token))
     End Sub
+
+    <Fact>
+    Public Sub Periods_are_read_from_the_year_and_month_of_DocDate()
+        Clean("T6B-YM")
+        For Each h As Transac.TransacHeaderType In {Hdr("T6B-YM1", "3", "2093/01/10", "P"), Hdr("T6B-YM2", "3", "2093/02/10", "P")}
+            Assert.True(t.Insert_TransacHeader(h))
+            Assert.Equal(1S, t.Insert_TransacDetail(Line(h.DocNo, "3", 1, 10)))
+        Next
+        Assert.Contains("2093/02", Col(t.GetPeriod(), "DocYear"))
+        Dim later As DataRow() = t.GetTransac("2093/01", VanNo, Item1).Tables("Transac").Select("DocNo LIKE 'T6B-YM%'")
+        Assert.Equal({"2093/02"}, later.Select(Function(r) CStr(r("DocPeriod"))))
+    End Sub
+
+    <Fact>
+    Public Sub Period_readers_sum_the_invoice_lines_of_the_months_and_the_route()
+        Clean("T6B-YP")
+        Dim other As Transac.TransacHeaderType = Hdr("T6B-YP2", "3", "2094/02/10", "P")
+        other.SalesNo = "T6BS2"
+        For Each h As Transac.TransacHeaderType In {Hdr("T6B-YP1", "3", "2094/01/10", "P"), other,
+                                                    Hdr("T6B-YP3", "3", "2094/04/10", "P"), Hdr("T6B-YP4", "3", "2094/01/20", "C")}
+            Assert.True(t.Insert_TransacHeader(h))
+            Assert.Equal(1S, t.Insert_TransacDetail(Line(h.DocNo, "3", 1, If(h.DocNo = "T6B-YP2", 20, 10))))
+        Next
+        Dim items As DataTable = t.GetTotalItemByPeriod("2094/01", "2094/03").Tables("SalesTransac")
+        Assert.Equal({"30"}, Col(items, "SumQty"))
+        Assert.Equal({"Soap T6B"}, Col(items, "ItemDesc"))
+        items = t.GetTotalItemByRouteByPeriod("T6BR", "2094/01", "2094/03").Tables("SalesTransac")
+        Assert.Equal({"T6BR|10"}, items.Rows.Cast(Of DataRow).Select(Function(r) r("RouteNo") & "|" & r("SumQty")))
+        Dim months As DataTable = t.GetSummarySalesTransacByPeriod("2094/01", "2094/03").Tables("SalesTransac")
+        Assert.Equal({"2094/01|10", "2094/02|20"}, months.Rows.Cast(Of DataRow).Select(Function(r) r("DocPeriod") & "|" & r("SumQty")))
+        months = t.GetSummarySalesTransacByRouteByPeriod("T6BR", "2094/01", "2094/03").Tables("SalesTransac")
+        Assert.Equal({"T6BR|2094/01|10"}, months.Rows.Cast(Of DataRow).Select(Function(r) r("RouteNo") & "|" & r("DocPeriod") & "|" & r("SumQty")))
+        Assert.Empty(Dialogs.Shown())
+    End Sub
+
+    <Fact>
+    Public Sub A_status_moves_only_from_the_old_status_given()
+        Clean("T6B-OS")
+        Assert.True(t.Insert_TransacHeader(Hdr("T6B-OS1", "3", "2095/01/01", "D")))
+        Assert.True(t.Insert_TransacHeader(Hdr("T6B-OS2", "3", "2095/01/01", "N")))
+        Assert.Equal(1S, t.UpdateDocStatus1("T6B-OS1", "3", "P", "D"))
+        Assert.Equal(0S, t.UpdateDocStatus1("T6B-OS2", "3", "P", "D"))
+        Assert.Equal({"P", "N"}, Col(Query("SELECT DocStatus FROM Transac_Header WHERE DocNo LIKE 'T6B-OS%' ORDER BY DocNo"), "DocStatus"))
+    End Sub
+
+    <Fact>
+    Public Sub The_requisition_quantity_is_the_total_of_its_lines()
+        Clean("T6B-RQ")
+        Dim h As Transac.TransacHeaderType = Hdr("T6B-RQ1", "1", "2096/01/04", "F")
+        h.UpdateStk = 1 : h.Date1 = "2096/01/04"
+        Assert.True(t.Insert_TransacHeader(h))
+        Assert.Equal(1S, t.Insert_TransacDetail(Line("T6B-RQ1", "1", 1, 36)))
+        Assert.Equal(1S, t.Insert_TransacDetail(Line("T6B-RQ1", "1", 2, 12)))
+        Assert.Equal(48, t.GetRequisitionQty(SalesNo, "2096/01/04"))
+    End Sub
 End Class

@@ -238,4 +238,18 @@ Public Class TripAndDocumentTests
         Assert.Equal("", dn.GenDocNo(DocNumber.TransactionType.CreatePO, True, 1))
         Assert.Equal({"GenDocNo"}, Dialogs.Shown())
     End Sub
+
+    <Fact>
+    Public Sub TripSchedule_of_one_group_shows_its_visit_dates_day_first()
+        Exec("DELETE FROM TripSchedule WHERE SalesNo = 'i4bS2'", "INSERT INTO TripSchedule(SalesNo, GroupCode, VisitDate)" &
+            " VALUES('i4bS2', 'i4bT7', '2024-03-11'), ('i4bS2', 'i4bT7', '2024-03-04'), ('i4bS2', 'i4bT8', '2024-03-05')")
+        Assert.Equal({"04/03/2024", "11/03/2024"}, Col(New TripSchedule().GetTripSchedule("i4bS2", "i4bT7"), "VisitDateDisplay"))
+    End Sub
+
+    <Fact>
+    Public Sub DocNumber_starts_a_blank_number_with_the_prefix_of_its_format()
+        SetNumbers("TV00000041")
+        Exec("UPDATE RunningNumber SET ReturnNo = ''")
+        Assert.Equal("RT00000001", New DocNumber().GenDocNo(DocNumber.TransactionType.ReturnType, True, 1))
+    End Sub
 End Class
