@@ -164,7 +164,9 @@ Public Class frmSmartGenerate
             End If
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, "CallCard", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Timer1.Stop()
+            Application.Exit()
         End Try
     End Sub
 
@@ -287,7 +289,7 @@ Public Class frmSmartGenerate
                         End If
                     Next
 
-                    If myDataView_Doc.Count > 0 Then
+                    If myDataRowView("SumNetTotal") > 0 AndAlso myDataView_Doc.Count > 0 Then
                         NumCustItem = NumCustItem + 1
                     End If
 

@@ -112,6 +112,8 @@ Public Class SmartGenerateTests
         AddInvoice("SGP-I1", "SGP1", "2026/03/01", 100, "A:2 B:1")
         AddInvoice("SGP-I2", "SGP1", "2026/03/08", 300, "A:4")
         AddInvoice("SGP-I3", "SGP1", "2026/03/09", 900, "C:9", status:="N")
+        ' A visit with a zero total holds no items and is not counted as one.
+        AddInvoice("SGP-I0", "SGP1", "2026/02/20", 0, "")
         AddStockCount("SGP-K1", "SGP1", "2026/03/08", "A", 7)
         Assert.Matches("^CallCard:\r\n Started=.+  Finshed=.+\r\n$", RunProgram(ConnStr).lblFinshed.Text)
         Assert.Equal({"2026/03/01 A 2 -", "2026/03/01 B 1 -", "2026/03/08 A 4 7"}, History("SGP1"))
