@@ -134,6 +134,8 @@ Public Class Category : Inherits Database
             iValue = Execute_Scalar_Integer()
         Catch ex As Exception
             MessageBox.Show(ex.Message)
+            'Count unknown: treat the category as still used by items
+            iValue = 1
         End Try
         Return CShort(iValue)
     End Function
