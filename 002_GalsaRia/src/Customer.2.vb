@@ -30,10 +30,9 @@ Partial Public Class Customer
 
     Friend Function Exist_AmphurCode(ByVal xAmphurCode As String, ByVal xProvCode As String) As Boolean
         Try
-            ' Unlike the one-argument overload, both values are wrapped in %, so this matches
-            ' codes that contain the text. For example, "01" also matches "1001".
-            cmdText = " SELECT COUNT(AmphurCode) FROM Amphur WHERE AmphurCode LIKE " & CSQ("%" & xAmphurCode & "%")
-            cmdText += " AND ProvCode LIKE " & CSQ("%" & xProvCode & "%")
+            ' Both values are compared exactly, so "01" does not match "1001".
+            cmdText = " SELECT COUNT(AmphurCode) FROM Amphur WHERE AmphurCode = " & CSQ(xAmphurCode)
+            cmdText += " AND ProvCode = " & CSQ(xProvCode)
 
             recordAffect = Execute_Scalar_Integer()
 
@@ -78,13 +77,13 @@ Partial Public Class Customer
     End Function
 
     ''' <summary>
-    ''' The province condition also uses contains-matching, so it narrows the search to districts
-    ''' whose ProvCode contains xProvCode.
+    ''' The province condition matches ProvCode exactly, so it narrows the search to districts
+    ''' whose ProvCode equals xProvCode.
     ''' </summary>
     Friend Function Get_AmphurCode_by_AmphurDesc(ByVal xAmphurDesc As String, ByVal xProvCode As String) As String
         Try
             cmdText = " SELECT AmphurCode FROM Amphur WHERE AmphurDesc LIKE " & CSQ("%" & xAmphurDesc & "%")
-            cmdText += " AND ProvCode LIKE " & CSQ("%" & xProvCode & "%")
+            cmdText += " AND ProvCode = " & CSQ(xProvCode)
 
             Return Execute_Scalar_String()
 
@@ -172,6 +171,7 @@ Partial Public Class Customer
             End If
 
         Catch ex As Exception
+            recordAffect = 0
             MessageBox.Show("Could not delete record from customer!" & _
             vbNewLine & ex.Message, "DeleteCustomer", _
             MessageBoxButtons.OK, MessageBoxIcon.Error)
