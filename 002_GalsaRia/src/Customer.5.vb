@@ -508,14 +508,13 @@ Partial Public Class Customer
                 Case "administrator"
                 Case "administrators"
                 Case Else
-                    If WHERE_Condition = True Then
-                        icmdtext += " WHERE"
-                    Else
-                        icmdtext += " AND"
-                    End If
-
                     ' The branch condition needs both a user ID and an employee code.
                     If Login_Account.UserID.Trim <> "" AndAlso Login_Account.EmpCode.Trim <> "" Then
+                        If WHERE_Condition = True Then
+                            icmdtext += " WHERE"
+                        Else
+                            icmdtext += " AND"
+                        End If
                         ' Limits rows to branches where the user's EmpCode is listed in
                         ' EmpOfBranch.
                         icmdtext += " BranchCode IN (SELECT DISTINCT BranchCode FROM EmpOfBranch WHERE EmpCode = " & CSQ(Login_Account.EmpCode) & ")"
@@ -547,13 +546,12 @@ Partial Public Class Customer
                 Case "administrators"
 
                 Case Else
-                    If WHERE_Condition = True Then
-                        icmdtext += " WHERE"
-                    Else
-                        icmdtext += " AND"
-                    End If
-
                     If Login_Account.UserID.Trim <> "" AndAlso Login_Account.EmpCode.Trim <> "" Then
+                        If WHERE_Condition = True Then
+                            icmdtext += " WHERE"
+                        Else
+                            icmdtext += " AND"
+                        End If
                         ' Covers the user's own sales number and employees whose ManagerNo is the
                         ' user. That is one level of reports only; staff under those reports are
                         ' not included.

@@ -225,6 +225,10 @@ Public Class CustomerTests
             t = Query(cust.Filter_Security_Sales("SELECT DocNo FROM CustOneTime WHERE DocNo LIKE 'CU5F%'", False))
             Assert.Equal({"CU5F1"}, t.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray())
 
+            ' A login without an employee code gets no condition, and no bare WHERE.
+            mDeclaration.Login_Account.EmpCode = ""
+            Assert.Equal("SELECT CustNo FROM Customer", cust.Filter_Security_Branch1("SELECT CustNo FROM Customer", True))
+            Assert.Equal("SELECT DocNo FROM CustOneTime", cust.Filter_Security_Sales("SELECT DocNo FROM CustOneTime", True))
             mDeclaration.Login_Account.GroupID = " Admin "
             Assert.Equal("SELECT CustNo FROM Customer", cust.Filter_Security_Branch1("SELECT CustNo FROM Customer", True))
         Finally
