@@ -14,13 +14,12 @@ Partial Public Class Customer
                 Case "administrators"
 
                 Case Else
-                    If WHERE_Condition = True Then
-                        icmdtext &= " WHERE"
-                    Else
-                        icmdtext &= " AND"
-                    End If
-
                     If mDeclaration.Login_Account.UserID.Trim <> "" AndAlso mDeclaration.Login_Account.EmpCode.Trim <> "" Then
+                        If WHERE_Condition = True Then
+                            icmdtext &= " WHERE"
+                        Else
+                            icmdtext &= " AND"
+                        End If
                         icmdtext &= " SalesNo =ANY(SELECT DISTINCT EmpCode FROM Employee WHERE EmpCode = " & CSQ(mDeclaration.Login_Account.EmpCode) & " OR ManagerNo = " & CSQ(mDeclaration.Login_Account.EmpCode) & " OR ManagerNo =ANY(SELECT DISTINCT EmpCode FROM Employee WHERE ManagerNo = " & CSQ(mDeclaration.Login_Account.EmpCode) & ") OR ManagerNo =ANY(SELECT DISTINCT EmpCode FROM Employee WHERE ManagerNo =ANY(SELECT EmpCode FROM Employee WHERE ManagerNo = " & CSQ(mDeclaration.Login_Account.EmpCode) & ")) OR ManagerNo =ANY(SELECT DISTINCT EmpCode FROM Employee WHERE ManagerNo =ANY(SELECT EmpCode FROM Employee WHERE ManagerNo =ANY(SELECT EmpCode FROM Employee WHERE ManagerNo = " & CSQ(mDeclaration.Login_Account.EmpCode) & "))) )"
                     End If
 
@@ -77,10 +76,11 @@ Partial Public Class Customer
                       " WHERE H.TransacType = '3' AND H.DocStatus = 'P' AND H.SalesNo = " & CSQ(xSalesNo) & " AND H.DocDate BETWEEN " & CSQ(xFromDate) & " AND " & CSQ(xToDate) & _
                       " ORDER BY C.CustNo,H.DocNo"
             Fill_DataSet(dsData, "Customer")
-
+            Return True
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Select_Customer_RPT", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
+            Return False
         End Try
     End Function
 #End Region
@@ -230,11 +230,11 @@ Partial Public Class Customer
                 cmdText = cAttribute
             End If
             If cmdText.Trim = "" Then
-                Select_Customer_Attribute(dsData, xPromType, xPromNo, xFilter_AttrTable, xFilter_AttrData)
+                result = Select_Customer_Attribute(dsData, xPromType, xPromNo, xFilter_AttrTable, xFilter_AttrData)
             Else
                 Fill_DataSet(dsData, "Customer")
+                result = True
             End If
-            result = True
         Catch ex As Exception
             result = False
             MessageBox.Show(ex.Message, "Select_Customer_Attribute_All_Fixed", MessageBoxButtons.OK, MessageBoxIcon.Error)
