@@ -362,6 +362,7 @@ Partial Public Class Customer
                    & " AND c.DocNo = " & CSQ(xDocNo)
 
             Fill_DataSet(dsData, "CustOneTime")
+            Select_OneTime = True
         Catch ex As Exception
             Select_OneTime = False
             MessageBox.Show(ex.Message, "Select_OneTime", MessageBoxButtons.OK, MessageBoxIcon.Error)
