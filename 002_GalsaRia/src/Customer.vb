@@ -197,6 +197,7 @@ Partial Public Class Customer
                 Save_Log(CurrentTask, "", cmdText, 0, 0, 1, 0, 0)
             End If
         Catch ex As Exception
+            recordAffect = 0
             MessageBox.Show("Could not edit record to customer!" & vbNewLine & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
         Return CShort(recordAffect)
@@ -375,6 +376,35 @@ Partial Public Class Customer
     Friend Function Save_Customer_OneTime(ByVal record As CustomerType) As Boolean
         Try
             If record.IsRecord Then
+                cmdText = " UPDATE Customer SET " _
+                         & "CustName = " & CSQ(record.CustName) & ", " _
+                         & "GroupCode = " & CSQ(record.GroupCode) & ", " _
+                         & "ShopTypeCode = " & CSQ(record.ShopTypeCode) & ", " _
+                         & "Contact1 = " & CSQ(record.Contact1) & ", " _
+                         & "Contact2 = " & CSQ(record.Contact2) & ", " _
+                         & "Addr1 = " & CSQ(record.Addr1) & ", " _
+                         & "Addr2 = " & CSQ(record.Addr2) & ", " _
+                         & "Postcode = " & CSQ(record.Postcode) & ", " _
+                         & "Tumbol = " & CSQ(record.Tumbol) & ", " _
+                         & "AmphurCode = " & CSQ(record.AmphurCode) & ", " _
+                         & "ProvCode = " & CSQ(record.ProvCode) & ", " _
+                         & "Phone = " & CSQ(record.Phone) & ", " _
+                         & "Status = " & CSQ(record.Status) & ", " _
+                         & "PayType = " & CSQ(record.PayType) & ", " _
+                         & "OneTime = " & CInt(record.OneTime) & ", " _
+                         & "BusinessType = " & CSQ(record.BusinessType) & ", " _
+                         & "Value1 = " & CSQ(record.Value1) & ", " _
+                         & "Value2 = " & CSQ(record.Value2) & ", " _
+                         & "Value3 = " & CSQ(record.Value3) & ", " _
+                         & "AreaCode = " & CSQ(record.AreaCode) & ", " _
+                         & "RegionCode = " & CSQ(record.RegionCode) & ", " _
+                         & "CompanyID = " & CSQ(record.CompanyID) & ", " _
+                         & "BranchCode = " & CSQ(record.BranchCode) & ", " _
+                         & "Latitude = " & CSQ(record.Latitude) & ", " _
+                         & "Longtitude = " & CSQ(record.Longtitude) & ", " _
+                         & "TaxID = " & CSQ(record.TaxID) & ", " _
+                         & "TaxBranchID = " & CSQ(record.TaxBranchID) _
+                         & " WHERE RTRIM(CustNo) = " & CSQ(record.CustNo.Trim)
             Else
                 ' Columns not listed, such as Term, Limit and Balance, take the table defaults.
                 cmdText = " INSERT INTO Customer(CustNo, CustName, GroupCode, ShopTypeCode, Contact1, Contact2, Addr1, Addr2, Postcode, Tumbol, AmphurCode, ProvCode, Phone, Status, PayType, OneTime, BusinessType, Value1, Value2, Value3, AreaCode,RegionCode, CompanyID, BranchCode, Latitude,Longtitude,TaxID,TaxBranchID) VALUES(" _
@@ -446,9 +476,8 @@ Partial Public Class Customer
     End Function
     Friend Function Exist_ProvCode(ByVal xProvCode As String) As Boolean
         Try
-            ' The code is wrapped in % on both sides, so this is a substring test. For example,
-            ' "1" counts as existing when any code such as "10" or "21" exists.
-            cmdText = " SELECT COUNT(ProvCode) FROM Province WHERE ProvCode LIKE " & CSQ("%" & xProvCode & "%")
+            ' The code is compared exactly, so a part of a code does not count as existing.
+            cmdText = " SELECT COUNT(ProvCode) FROM Province WHERE ProvCode = " & CSQ(xProvCode)
             recordAffect = Execute_Scalar_Integer()
             If recordAffect > 0 Then
                 Return True

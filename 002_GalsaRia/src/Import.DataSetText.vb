@@ -1359,7 +1359,7 @@ Public Class Import
 
                             ' ProvCode may hold either a code or a province name. An unknown code
                             ' is looked up as a description and replaced by the matching code.
-                            If Not Customer.Exist_ProvCode(CustomerRecord.ProvCode) Then
+                            If CustomerRecord.ProvCode <> "" AndAlso Not Customer.Exist_ProvCode(CustomerRecord.ProvCode) Then
                                 CustomerRecord.ProvCode = Customer.Get_ProvCode_by_ProvDesc(CustomerRecord.ProvCode)
                             End If
 
@@ -1513,7 +1513,7 @@ Public Class Import
 
                         ' An unknown province code is treated as a name and replaced by its code.
                         ' The district lookup then uses that resolved province.
-                        If Not CustomerAddress.Exist_ProvCode(CustomerAddressRecord.ProvCode) Then
+                        If CustomerAddressRecord.ProvCode <> "" AndAlso Not CustomerAddress.Exist_ProvCode(CustomerAddressRecord.ProvCode) Then
                             CustomerAddressRecord.ProvCode = CustomerAddress.Get_ProvCode_by_ProvDesc(CustomerAddressRecord.ProvCode)
                         End If
                         If Not CustomerAddress.Exist_AmphurCode(CustomerAddressRecord.AmphurCode, CustomerAddressRecord.ProvCode) Then
