@@ -463,7 +463,7 @@ Public Class CustomerAddress
 
     ''' <summary>
     ''' Moves every address row from one customer number to another. It returns the number of rows
-    ''' that Execute_NonQuery reported.
+    ''' that Execute_NonQuery reported, or 0 when the update fails.
     ''' </summary>
     Public Function EditCustAddr_CustomerNo(ByVal OldCustNo As String, ByVal NewCustNo As String) As Short
         Try
@@ -473,7 +473,8 @@ Public Class CustomerAddress
             recordAffect = Execute_NonQuery()
 
         Catch ex As Exception
-
+            _ERR = ex.Message
+            recordAffect = 0
         End Try
 
         Return CShort(recordAffect)
@@ -482,12 +483,11 @@ Public Class CustomerAddress
 #End Region
 
     ''' <summary>
-    ''' Wildcards on both sides make this a substring test. For example, "1" also matches "10" and
-    ''' "21".
+    ''' The code is compared exactly, so "1" does not match "10" or "21".
     ''' </summary>
     Friend Function Exist_ProvCode(ByVal xProvCode As String) As Boolean
         Try
-            cmdText = " SELECT COUNT(ProvCode) FROM Province WHERE ProvCode LIKE " & CSQ("%" & xProvCode & "%")
+            cmdText = " SELECT COUNT(ProvCode) FROM Province WHERE ProvCode = " & CSQ(xProvCode)
             recordAffect = Execute_Scalar_Integer()
             If recordAffect > 0 Then
                 Return True
@@ -517,11 +517,11 @@ Public Class CustomerAddress
     End Function
 
     ''' <summary>
-    ''' Both codes are substring matches, so a short code can match several amphurs or provinces.
+    ''' Both codes are compared exactly, so a short code does not match longer ones.
     ''' </summary>
     Friend Function Exist_AmphurCode(ByVal xAmphurCode As String, ByVal xProvCode As String) As Boolean
         Try
-            cmdText = " SELECT COUNT(AmphurCode) FROM Amphur WHERE AmphurCode LIKE " & CSQ("%" & xAmphurCode & "%") & " AND ProvCode LIKE " & CSQ("%" & xProvCode & "%")
+            cmdText = " SELECT COUNT(AmphurCode) FROM Amphur WHERE AmphurCode = " & CSQ(xAmphurCode) & " AND ProvCode = " & CSQ(xProvCode)
             recordAffect = Execute_Scalar_Integer()
             If recordAffect > 0 Then
                 Return True
@@ -556,12 +556,11 @@ Public Class CustomerAddress
     End Function
 
     ''' <summary>
-    ''' Narrows the name search to provinces whose code contains xProvCode. Both parts are still
-    ''' substring matches.
+    ''' Narrows the name search, a substring match, to the province whose code is xProvCode.
     ''' </summary>
     Friend Function Get_AmphurCode_by_AmphurDesc(ByVal xAmphurDesc As String, ByVal xProvCode As String) As String
         Try
-            cmdText = " SELECT AmphurCode FROM Amphur WHERE AmphurDesc LIKE " & CSQ("%" & xAmphurDesc & "%") & " AND ProvCode LIKE " & CSQ("%" & xProvCode & "%")
+            cmdText = " SELECT AmphurCode FROM Amphur WHERE AmphurDesc LIKE " & CSQ("%" & xAmphurDesc & "%") & " AND ProvCode = " & CSQ(xProvCode)
             Get_AmphurCode_by_AmphurDesc = Execute_Scalar_String()
         Catch ex As Exception
             Get_AmphurCode_by_AmphurDesc = ""
