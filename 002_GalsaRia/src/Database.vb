@@ -94,6 +94,7 @@ Public Class Database
     ''' </summary>
     Protected Friend Function Open_Connection() As Boolean
         Try
+            If _Odbc_Conn IsNot Nothing Then _Odbc_Conn.Dispose()
             _Odbc_Conn = New Odbc.OdbcConnection
             _Odbc_Cmd = New Odbc.OdbcCommand
             With _Odbc_Conn
@@ -236,6 +237,7 @@ Public Class Database
             ' Also reached when the connection type is not ODBC, in which case nothing was filled.
             result = True
         Catch ex_ As Exception
+            result = False
             If Return_Error_Database(ex_, Err) = True Then
                 Fill_DataSet(dsData, iTableName)
             End If
@@ -273,7 +275,8 @@ Public Class Database
             End Select
             result = True
         Catch ex_ As Exception
-            Re_Connect_Login(ex_, Err)
+            result = False
+            Return_Error_Database(ex_, Err)
         End Try
         Return result
     End Function
@@ -306,6 +309,7 @@ Public Class Database
             End Select
             result = True
         Catch ex_ As Exception
+            result = False
             Return_Error_Database(ex_, Err)
         End Try
         Return result
@@ -334,10 +338,12 @@ Public Class Database
                     _Odbc_Da = New Odbc.OdbcDataAdapter(_Odbc_Cmd)
                     _Odbc_Da.FillLoadOption = LoadOption.OverwriteChanges
                     _Odbc_Da.Fill(dtData)
+                    dtData.TableName = iTableName
             End Select
             result = True
         Catch ex_ As Exception
-            Re_Connect_Login(ex_, Err)
+            result = False
+            Return_Error_Database(ex_, Err)
         End Try
         Return result
     End Function
@@ -377,8 +383,8 @@ Public Class Database
                     End If
                     _Odbc_Cmd.Connection = _Odbc_Conn
                     If _Exist_Transaction = True Then _Odbc_Cmd.Transaction = _Odbc_Trans
-                    ' CommandType is set on the shared command and never reset, so later calls
-                    ' that do not set it also run as StoredProcedure.
+                    ' CommandType is set on the shared command for this call and set back to Text
+                    ' when the call ends.
                     _Odbc_Cmd.CommandType = CommandType.StoredProcedure
                     _Odbc_Cmd.CommandText = cmdText
 
@@ -387,6 +393,8 @@ Public Class Database
             End Select
         Catch ex_ As Exception
             Return_Error_Database(ex_, Err)
+        Finally
+            If _Odbc_Cmd IsNot Nothing Then _Odbc_Cmd.CommandType = CommandType.Text
         End Try
         Return _Record
     End Function
@@ -742,6 +750,8 @@ Public Class Database
             If Return_Error_Database(ex_, Err) = True Then
                 Execute_NonQuery_PROC()
             End If
+        Finally
+            If _Odbc_Cmd IsNot Nothing Then _Odbc_Cmd.CommandType = CommandType.Text
         End Try
         Return _Record
     End Function
@@ -780,6 +790,7 @@ Public Class Database
                     _Record = _Odbc_Cmd.ExecuteNonQuery()
             End Select
         Catch ex_ As Exception
+            _Record = -1
             If Return_Error_Database(ex_, Err) = True Then
                 Execute_NonQuery()
             End If
@@ -804,6 +815,7 @@ Public Class Database
                     ErrMessage = Split(arrTmp(0), " [")(1)
                     ' 08S01 is the ODBC SQLSTATE for a communication link failure.
                     If ErrMessage = "08S01" Then
+                        _ERR_MSG = ex_.Message + vbNewLine + ex_.InnerException.Message
                         Dim _result As Boolean = False
                         Return _result
                     End If
@@ -885,6 +897,7 @@ Public Class Database
                     If _Exist_Transaction = True Then _Odbc_Cmd.Transaction = _Odbc_Trans
                     _Odbc_Cmd.CommandText = cmdText
                     _Object = _Odbc_Cmd.ExecuteScalar
+                    If IsDBNull(_Object) Then _Object = Nothing
             End Select
         Catch ex_ As Exception
             If Re_Connect_Login(ex_, Err) = True Then
@@ -916,6 +929,7 @@ Public Class Database
                     If _Exist_Transaction = True Then _Odbc_Cmd.Transaction = _Odbc_Trans
                     _Odbc_Cmd.CommandText = cmdText
                     _Object = _Odbc_Cmd.ExecuteScalar
+                    If IsDBNull(_Object) Then _Object = Nothing
             End Select
         Catch ex_ As Exception
             If Re_Connect_Login(ex_, Err) = True Then
@@ -947,6 +961,7 @@ Public Class Database
                     If _Exist_Transaction = True Then _Odbc_Cmd.Transaction = _Odbc_Trans
                     _Odbc_Cmd.CommandText = cmdText
                     _Object = _Odbc_Cmd.ExecuteScalar
+                    If IsDBNull(_Object) Then _Object = Nothing
             End Select
         Catch ex_ As Exception
             If Return_Error_Database(ex_, Err) = True Then
