@@ -82,6 +82,7 @@ Public Class DatabaseText
             cmd.CommandType = CommandType.TableDirect
         Catch ex As Exception
             MessageBox.Show(ex.Message, "New DatabaseText")
+            Throw
         End Try
     End Sub
     Public Function GetDataText(ByVal DBName As String) As DataSet
