@@ -209,6 +209,16 @@ Public Class DocNumber
                         DocNo = CStr(myDr("AdjustNo"))
                     Case TransactionType.AdjustByTake
                         DocNo = CStr(myDr("AdjTakeNo"))
+                    Case TransactionType.Received_Supplier
+                        DocNo = CStr(myDr("ReceivedSuppNo"))
+                    Case TransactionType.Return_Supplier
+                        DocNo = CStr(myDr("ReturnSuppNo"))
+                    Case TransactionType.CreateFromOrderBooking
+                        DocNo = CStr(myDr("InvoiceNo"))
+                    Case TransactionType.CreateCN
+                        DocNo = CStr(myDr("CnNo"))
+                    Case TransactionType.CreatePO
+                        DocNo = CStr(myDr("PONo"))
                 End Select
             End If
         Catch x As Exception
@@ -233,8 +243,9 @@ Public Class DocNumber
             Else
                 Return True
             End If
-        Catch
-            Return False
+        Catch x As Exception
+            _ERR = x.Message
+            Return True
         End Try
 
     End Function

@@ -223,6 +223,7 @@ Public Class TripAndDocumentTests
         Next
         Assert.Equal("CN00000031", dn.GenDocNo(DocNumber.TransactionType.CreateCN, True, 1))
         Assert.Equal("PO00000090", Scalar("SELECT PONo FROM RunningNumber"))
+        Assert.Equal("PO00000090", dn.GetLastDocNo(DocNumber.TransactionType.CreatePO))
         Assert.Equal("TV00000041", dn.GetLastDocNo(DocNumber.TransactionType.ToVanType))
         Assert.Equal("AT00000050", dn.GetLastDocNo(DocNumber.TransactionType.AdjustByTake))
         Assert.Equal(1, CInt(dn.UpdateDocNo_Import("RS00000061", DocNumber.TransactionType.Received_Supplier)))
