@@ -77,6 +77,7 @@ Public Class DocumentType
             If intRecordCount > 0 Then Return True Else Return False
 
         Catch ex As Exception
+            _ERR = ex.Message
             Return False
         End Try
 
