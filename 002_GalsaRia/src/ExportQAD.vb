@@ -437,6 +437,7 @@ Public Class ExportQAD
             ' The commit happens once, after every document is written and flagged. The file is
             ' closed only afterwards, in Finally.
             If oResult.Result = True Then
+                o_StreamWriter.Flush()
                 Call oTransac.COMMIT_TRANS()
                 oResult.Result = True
             Else
@@ -447,6 +448,7 @@ Public Class ExportQAD
             Call oTransac.ROLLBACK_TRANS()
             oResult.Result = False
             System.Windows.Forms.MessageBox.Show(ex.Message, "Sales_And_Return_Transaction", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
+            Delete_PartialFile(o_StreamWriter, o_FileStream, l_PathFileName)
         Finally
             'Close File.
             If oResult.Total > 0 Then
@@ -587,6 +589,7 @@ Public Class ExportQAD
                 System.Windows.Forms.Application.DoEvents()
             Next
             If l_Result.Result = True Then
+                o_StreamWriter.Flush()
                 Call oPayment.COMMIT_TRANS()
                 l_Result.Result = True
             Else
@@ -597,6 +600,7 @@ Public Class ExportQAD
             Call oPayment.ROLLBACK_TRANS()
             l_Result.Result = False
             System.Windows.Forms.MessageBox.Show(ex.Message, "Payment_Transaction", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
+            Delete_PartialFile(o_StreamWriter, o_FileStream, l_PathFileName)
         Finally
             'Close File.
             If l_Result.Total > 0 Then
@@ -606,4 +610,18 @@ Public Class ExportQAD
         End Try
         Return l_Result
     End Function
+
+    ''' <summary>
+    ''' Closes an export file that was left part-written by an error and deletes it, so the rolled
+    ''' back documents are not sent twice.
+    ''' </summary>
+    Private Shared Sub Delete_PartialFile(ByVal iStreamWriter As System.IO.StreamWriter, ByVal iFileStream As System.IO.FileStream, ByVal iPathFileName As String)
+        If iFileStream Is Nothing Then Exit Sub
+        Try
+            If iStreamWriter IsNot Nothing Then iStreamWriter.Close()
+        Catch
+        End Try
+        iFileStream.Close()
+        System.IO.File.Delete(iPathFileName)
+    End Sub
 End Class
