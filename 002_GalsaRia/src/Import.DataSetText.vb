@@ -528,7 +528,7 @@ Public Class Import
                         iRecord.UnitFactor = CV.Double(dr("UnitFactor"))
                         iRecord.UnitPrice = CV.Double(dr("UnitPrice"))
                         iRecord.UnitCost = CV.Double(dr("UnitCost"))
-                        iRecord.Barcode = CV.Double(dr("Barcode"))
+                        iRecord.Barcode = CV.String(dr("Barcode"))
                         ' Units from the file get status 2, and the piece unit generated below
                         ' gets status 1.
                         iRecord.UnitStatus = 2
@@ -1763,6 +1763,7 @@ Public Class Import
                         ' TableType "02" or "OB" updates OB transactions, while "03"/"IR" and
                         ' "04"/"VS" both update invoice transactions. Any other TableType calls no
                         ' update.
+                        Result = False
                         Select Case DCRecord.TableType
 
                             Case Is = "02", "OB"
@@ -1892,12 +1893,12 @@ Public Class Import
                                         AndAlso tmpToWHS = pTmpToWHS _
                                         AndAlso tmpTransacType = pTmpTransacType) Then
 
-                                    ' pTmpToWHS is empty only before the first header. Otherwise
+                                    ' pTmpToWHS is empty only when no header is open. Otherwise
                                     ' this writes the running total of the header just closed,
                                     ' because tmpInvno still holds that header's number here.
                                     If pTmpToWHS <> "" Then
 
-                                        TransacObj.Update_NetTotal_Import(tmpInvno, tmpTransacType, tmpNetTotal)
+                                        TransacObj.Update_NetTotal_Import(tmpInvno, pTmpTransacType, tmpNetTotal)
                                     End If
 
                                     Select Case tmpTransacType
@@ -1915,10 +1916,13 @@ Public Class Import
                                             tmpInvno = ""
                                             AffectRow.ERR = tmpTransacType & " : Invalid TransacType Data.!!!"
                                             ' Any other DocType is logged and the row skipped. The
-                                            ' previous-row keys are left unchanged, so every
-                                            ' following row of that type is checked and logged
-                                            ' again.
+                                            ' previous-row keys are cleared, so the next valid row
+                                            ' opens a new header and every following row of that
+                                            ' type is checked and logged again.
                                             SaveErrorFile("", FileERR, LineCount, AffectRow.ERR, "DocNo=" & tmpDocNo & ",RefNo" & tmpRefNo & ",TransacType=" & TransacHeaderRecord.TransacType & ",DocDate=" & TransacHeaderRecord.DocDate)
+                                            pTmpFromWHS = ""
+                                            pTmpToWHS = ""
+                                            pTmpTransacType = ""
                                             Continue For
 
                                     End Select
@@ -2296,11 +2300,16 @@ Public Class Import
                     End Try
                 Next
 
+                If pTmpToWHS <> "" Then
+                    TransacObj.Update_NetTotal_Import(tmpInvno, pTmpTransacType, tmpNetTotal)
+                End If
+
             End If
             ' The commit keeps every row that got through, even when other rows were logged as
             ' errors.
             TransacObj.COMMIT_TRANS()
         Catch ex As Exception
+            AffectRow.Result = False
             AffectRow.ERR = TransacObj.ERR
             TransacObj.ROLLBACK_TRANS()
             MessageBox.Show(ex.Message, "Import_Transfer", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -2492,7 +2501,7 @@ Public Class Import
                                         Continue For
                                     End If
 
-                                ElseIf tmpInvno = "" Then
+                                Else
                                     AffectRow.ERR = TransacObj.ERR
                                     SaveErrorFile("", FileERR, LineCount, AffectRow.ERR, "Duplicate with RefNo=" & tmpRefNo & ",TransacType=" & tmpTransacType & ",DocDate=" & TransacHeaderRecord.DocDate)
                                     Continue For
@@ -2851,7 +2860,7 @@ Public Class Import
 
             If System.IO.File.Exists(_InterfacePath & "\" & FileName) Then
 
-                TextDB = Import.TextDB.GetDataText("Stock.txt")
+                TextDB = Import.TextDB.GetDataText(FileName)
                 iProgress.Maximum = TextDB.Tables(0).Rows.Count
                 iProgress.Value = 0
 
@@ -2873,7 +2882,7 @@ Public Class Import
                     If AffectRow.Result Then
                         AffectRow.Inserted += 1
                     Else
-                        AffectRow.ERR = iRecord.ItemCode & ","
+                        AffectRow.ERR = AffectRow.ERR & iRecord.ItemCode & ","
                     End If
                 Next
             End If
@@ -2920,6 +2929,7 @@ Public Class Import
 
                 Dim reader As System.IO.StreamReader
                 reader = New System.IO.StreamReader(_InterfacePath & "\" & FileName)
+                Try
                 line = ""
                 While Not reader.EndOfStream
                     line = reader.ReadLine
@@ -2943,9 +2953,6 @@ Public Class Import
                         AffectRow.Result = StockOnVan.Save_StockOnVan_Import(iRecord)
                         If AffectRow.Result Then
                             AffectRow.Inserted += 1
-                            If AffectRow.Inserted >= 420 Then
-                                MessageBox.Show(AffectRow.Inserted, "Inserted", MessageBoxButtons.OK, MessageBoxIcon.Information)
-                            End If
                         Else
                             AffectRow.ERR = StockOnVan.ERR
                         End If
@@ -2953,8 +2960,10 @@ Public Class Import
 
                 End While
 
+                Finally
                 reader.Dispose()
                 reader.Close()
+                End Try
 
             End If
 
