@@ -44,8 +44,8 @@ Public Class Outstanding
             cmdText = cmdText & CSQ(record.CustNo)
             cmdText = cmdText & ", " & CSQ(record.InvNumber)
             cmdText = cmdText & ", " & CSQ(record.InvDate)
-            cmdText = cmdText & ", " & record.Balance
-            cmdText = cmdText & ", " & record.PayTotal
+            cmdText = cmdText & ", " & record.Balance.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            cmdText = cmdText & ", " & record.PayTotal.ToString(System.Globalization.CultureInfo.InvariantCulture)
             cmdText = cmdText & ", " & record.Completely
             cmdText = cmdText & ")"
             recordAffect = Execute_NonQuery()
@@ -54,6 +54,7 @@ Public Class Outstanding
             End If
         Catch ex As Exception
             MessageBox.Show("Could not add new record to outstanding!" & vbNewLine & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            recordAffect = 0
         End Try
 
         Return recordAffect
@@ -98,6 +99,7 @@ Public Class Outstanding
             End If
         Catch ex As Exception
             MessageBox.Show("Could not edit record to outstanding!" & vbNewLine & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            recordAffect = 0
         End Try
 
         Return recordAffect
@@ -132,6 +134,7 @@ Public Class Outstanding
             recordAffect = Execute_NonQuery()
         Catch ex As Exception
             MessageBox.Show("Could not delete record from outstanding!" & vbNewLine & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            recordAffect = 0
         End Try
 
         Return recordAffect
@@ -148,6 +151,7 @@ Public Class Outstanding
             End If
         Catch ex As Exception
             MessageBox.Show("Could not delete record from outstanding!" & vbNewLine & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            recordAffect = 0
         End Try
 
         Return recordAffect
@@ -162,6 +166,7 @@ Public Class Outstanding
             recordAffect = Execute_NonQuery()
         Catch ex As Exception
             MessageBox.Show("Could not edit record to Outstanding!" & vbNewLine & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            recordAffect = 0
         End Try
 
         Return recordAffect
