@@ -696,9 +696,9 @@ Public Class Payment
             ' A true xReturn keeps only groups whose summed amount is negative, and false keeps
             ' only positive ones. Groups that sum to exactly zero are returned in neither case.
             If xReturn Then
-                cmdText &= " AND InvoiceAmount < 0"
+                cmdText &= " AND SUM(D.PaymentAmt) < 0"
             Else
-                cmdText &= " AND InvoiceAmount > 0"
+                cmdText &= " AND SUM(D.PaymentAmt) > 0"
             End If
             cmdText &= " ORDER BY TH.DocDate,H.SalesNo,H.CustNo,H.PaymentNo,D.InvNo"
             Fill_DataSet(dsData, "PaymentDetail")
