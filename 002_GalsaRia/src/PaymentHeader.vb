@@ -283,9 +283,9 @@ Public Class PaymentHeader
 
                ' The caller passes True only when the query has no WHERE clause yet, so the
                ' condition opens one instead of being joined with AND.
-               If WHERE_Condition Then
+               If WHERE_Condition AndAlso Login_Account.UserID.Trim <> "" AndAlso Login_Account.EmpCode.Trim <> "" Then
                   icmdtext &= " WHERE"
-               Else
+               ElseIf Login_Account.UserID.Trim <> "" AndAlso Login_Account.EmpCode.Trim <> "" Then
                   icmdtext &= " AND"
                End If
 
@@ -309,9 +309,9 @@ Public Class PaymentHeader
             Case "rbsadmin", "admin", "administrator", "administrators"
             Case Else
 
-               If WHERE_Condition Then
+               If WHERE_Condition AndAlso Login_Account.UserID.Trim <> "" AndAlso Login_Account.EmpCode.Trim <> "" Then
                   icmdtext &= " WHERE"
-               Else
+               ElseIf Login_Account.UserID.Trim <> "" AndAlso Login_Account.EmpCode.Trim <> "" Then
                   icmdtext &= " AND"
                End If
 
