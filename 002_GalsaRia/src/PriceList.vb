@@ -72,9 +72,10 @@ Public Class PriceList
 
         Catch ex As Exception
             MessageBox.Show("Could not add new record to price list!" & vbCrLf & ex.Message, "AddPriceList", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            recordAffect = 0
         End Try
-        ' recordAffect is a shared field. If the command throws, it is not reassigned, so this
-        ' returns whatever the previous command left in it.
+        ' recordAffect is a shared field. If the command throws, it is reset to 0 in the Catch
+        ' block, so this returns 0.
         Return recordAffect
     End Function
     ' **** End Add New ****
@@ -201,8 +202,8 @@ Public Class PriceList
             If recordAffect > 0 Then
                 Return True
             Else
-                ' When no row matched, _ERR is left as it was. The other import methods copy
-                ' _ERR_MSG in that case.
+                ' When no row matched, _ERR_MSG is copied, as in the other import methods.
+                _ERR = _ERR_MSG
                 Return False
             End If
         Catch ex As Exception
@@ -309,6 +310,7 @@ Public Class PriceList
             End If
         Catch ex As Exception
             MessageBox.Show("Could not delete record from price list!" & vbCrLf & ex.Message, "DeletePriceListByPriceNo", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            recordAffect = 0
         End Try
 
         Return recordAffect
@@ -454,12 +456,11 @@ Public Class PriceList
             cmdText &= CSQ(record.PriceListNo)
             cmdText &= "," & CSQ(record.ItemCode)
             cmdText &= "," & CSQ(record.UnitCode)
-            ' The Double values are turned into text with the current culture, so a period must be
-            ' the decimal separator. Otherwise 12.5 is written as 12,5 and becomes two separate
-            ' values in the list.
-            cmdText &= "," & record.UnitFactor
-            cmdText &= "," & record.UnitPrice
-            cmdText &= "," & record.UnitVat
+            ' The Double values are turned into text with the invariant culture, so a period is
+            ' always the decimal separator and 12.5 stays one value in the list.
+            cmdText &= "," & record.UnitFactor.ToString(Globalization.CultureInfo.InvariantCulture)
+            cmdText &= "," & record.UnitPrice.ToString(Globalization.CultureInfo.InvariantCulture)
+            cmdText &= "," & record.UnitVat.ToString(Globalization.CultureInfo.InvariantCulture)
             cmdText &= ")"
 
             recordAffect = Execute_NonQuery()
