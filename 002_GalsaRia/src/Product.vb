@@ -110,6 +110,7 @@ Public Class Product
                 LANRERO.Save_Log(LANRERO.CurrentTask, "", cmdText, 0, 1, 0, 0, 0)
             End If
         Catch ex As Exception
+            recordAffect = 0
             MessageBox.Show(ex.Message, "AddProduct", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
         Return recordAffect
@@ -158,6 +159,7 @@ Public Class Product
                 LANRERO.Save_Log(LANRERO.CurrentTask, "", cmdText, 0, 0, 1, 0, 0)
             End If
         Catch ex As Exception
+            recordAffect = 0
             MessageBox.Show(ex.Message, "EditProduct", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
         Return recordAffect
@@ -244,7 +246,9 @@ Public Class Product
             cmdText += ", Factor5 = " & record.Factor5
             cmdText += ", Factor6 = " & record.Factor6
             cmdText += ", Factor7 = " & record.Factor7
+            cmdText += ", Factor8 = " & record.Factor8
             cmdText += ", Factor9 = " & record.Factor9
+            cmdText += ", Factor10 = " & record.Factor10
             cmdText += ", Mix = " & record.Mix
             cmdText += ", IsCase = " & record.IsCase
             cmdText += ", NoDisc = " & record.NoDisc
@@ -617,6 +621,7 @@ Public Class Product
         Catch ex As Exception
             MessageBox.Show("Could not read product data!" & vbCrLf & ex.Message, "GetProduct", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
+            If Odbc_Dr IsNot Nothing AndAlso Not Odbc_Dr.IsClosed Then Odbc_Dr.Close()
         End Try
 
         Return record
@@ -680,6 +685,7 @@ Public Class Product
         Catch ex As Exception
             MessageBox.Show("Could not read product data!" & vbCrLf & ex.Message, "GetProduct", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
+            If Odbc_Dr IsNot Nothing AndAlso Not Odbc_Dr.IsClosed Then Odbc_Dr.Close()
         End Try
 
         Return record
@@ -1978,6 +1984,7 @@ Public Class Product
             cmdText = " UPDATE Item SET SuperSKU = '' WHERE SuperSKU = " & CSQ(xSuperSKU)
             recordAffect = Execute_NonQuery()
             If recordAffect > 0 Then
+                Clear_Product_SuperSKU = True
                 LANRERO.Save_Log(LANRERO.CurrentTask, "", cmdText, 0, 0, 1, 0, 0)
             End If
         Catch ex As Exception
@@ -1996,6 +2003,7 @@ Public Class Product
             cmdText = " UPDATE Item SET SuperSKU = " & CSQ(xSuperSKU) & " WHERE ItemCode = " & CSQ(xItemCode)
             recordAffect = Execute_NonQuery()
             If recordAffect > 0 Then
+                Update_Product_SuperSKU = True
                 LANRERO.Save_Log(LANRERO.CurrentTask, "", cmdText, 0, 0, 1, 0, 0)
             End If
         Catch ex As Exception
@@ -2017,6 +2025,7 @@ Public Class Product
                 cmdText = " UPDATE Item SET SuperSKU = " & CSQ(xSuperSKU) & " WHERE ItemCode IN (" & xSelected_ItemCode & ")"
                 recordAffect = Execute_NonQuery()
                 If recordAffect > 0 Then
+                    Update_Product_SuperSKU_Selected = True
                     LANRERO.Save_Log(LANRERO.CurrentTask, "", cmdText, 0, 0, 1, 0, 0)
                 End If
             End If
