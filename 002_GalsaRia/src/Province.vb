@@ -105,6 +105,7 @@ Public Class Province
                 Save_Log(CurrentTask, "", cmdText, 0, 1, 0, 0, 0)
             End If
         Catch ex As Exception
+            recordAffect = 0
             MessageBox.Show("Could not add new record to province!" & vbNewLine & ex.Message, "AddProvince", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
         Return recordAffect
@@ -145,6 +146,7 @@ Public Class Province
                 Save_Log(CurrentTask, "", cmdText, 0, 0, 1, 0, 0)
             End If
         Catch ex As Exception
+            recordAffect = 0
             MessageBox.Show("Could not edit record to province!" & vbNewLine & ex.Message, "EditProvince", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
         Return recordAffect
@@ -194,6 +196,7 @@ Public Class Province
                 Save_Log(CurrentTask, "", cmdText, 0, 0, 0, 1, 0)
             End If
         Catch ex As Exception
+            recordAffect = 0
             MessageBox.Show("Could not delete record from province!" & vbNewLine & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
         Return recordAffect
