@@ -212,8 +212,9 @@ Public Class Region
         Catch ex As Exception
             MessageBox.Show("Could not delete record from Region!" & vbNewLine & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             result = False
+            recordAffect = 0
         End Try
-        Return result
+        Return recordAffect
     End Function
 
 

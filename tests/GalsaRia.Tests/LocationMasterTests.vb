@@ -167,9 +167,9 @@ Public Class LocationMasterTests
         Assert.Equal("Southern", r.GetRegionDesc("i4aR2"))
         Assert.False(r.EditRegion_Import(New Region.RegionType With {.RegionCode = "i4aR9"}))
 
-        r.DeleteRegion("i4aR2", "C2")
+        Assert.Equal(0S, r.DeleteRegion("i4aR2", "C2"))
         Assert.Equal(1S, r.IsExist("i4aR2"))
-        r.DeleteRegion("i4aR2", "C1")
+        Assert.Equal(1S, r.DeleteRegion("i4aR2", "C1"))
         Assert.Equal(0S, r.IsExist("i4aR2"))
         Assert.True(r.DeleteRegion_Import("i4aR2"))
         Assert.Equal(0, Logged("i4aR2", 1, 0, 0) + Logged("i4aR2", 0, 0, 1))
