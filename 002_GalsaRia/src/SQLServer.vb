@@ -81,6 +81,7 @@ Public Class SQLServer
     Friend Function Connect_SQLServer(ByVal strConnection As String) As Boolean
         Try
             _strconn_sql = strConnection
+            If _conn_SQL IsNot Nothing Then _conn_SQL.Dispose()
             _conn_SQL = New SqlConnection
             _cmd_SQL = New SqlCommand
             With _conn_SQL
@@ -172,6 +173,7 @@ Public Class SQLServer
         Try
             ReOpen_SQL()
             _da = New SqlClient.SqlDataAdapter(cmdText, _conn_SQL)
+            If _HasTransaction = True Then _da.SelectCommand.Transaction = _transaction
             ' Rows matched by primary key have both current and original values replaced, so
             ' unsaved edits to them in dsData are lost. Without a key, the rows are appended
             ' instead.
@@ -240,10 +242,13 @@ Public Class SQLServer
             If _HasTransaction = True Then _cmd_SQL.Transaction = _transaction
             _cmd_SQL.CommandText = cmdText
             _object = _cmd_SQL.ExecuteScalar()
+            If IsDBNull(_object) Then _object = Nothing
         Catch sqlex As SqlException
+            MessageBox.Show(sqlex.Message, "SQL_Execute_Scalar_Integer")
             _object = 0
         End Try
-        ' Nothing converts to 0, so an empty result looks the same as a failed query.
+        ' Nothing converts to 0: an empty result gives 0, and so does a failed query, after its
+        ' message.
         Return _object
     End Function
     Protected Friend Function Execute_Scalar_Double() As Double
@@ -253,7 +258,9 @@ Public Class SQLServer
             If _HasTransaction = True Then _cmd_SQL.Transaction = _transaction
             _cmd_SQL.CommandText = cmdText
             _object = _cmd_SQL.ExecuteScalar()
+            If IsDBNull(_object) Then _object = Nothing
         Catch sqlex As SqlException
+            MessageBox.Show(sqlex.Message, "SQL_Execute_Scalar_Double")
             _object = 0
         End Try
         Return _object
@@ -265,7 +272,9 @@ Public Class SQLServer
             If _HasTransaction = True Then _cmd_SQL.Transaction = _transaction
             _cmd_SQL.CommandText = cmdText
             _object = _cmd_SQL.ExecuteScalar()
+            If IsDBNull(_object) Then _object = Nothing
         Catch sqlex As SqlException
+            MessageBox.Show(sqlex.Message, "SQL_Execute_Scalar_Date")
             _object = Nothing
         End Try
         ' Nothing converts to Date.MinValue, both for an empty result and for a failed query.
