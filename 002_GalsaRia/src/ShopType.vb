@@ -96,6 +96,7 @@ Public Class ShopType
             ' The error is shown to the user and not rethrown, so callers learn of failure only
             ' through the returned count.
             MessageBox.Show("Could not add new record to shoptype!" & vbNewLine & ex.Message, "AddShopType", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            recordAffect = 0
         End Try
         Return recordAffect
     End Function
@@ -180,6 +181,7 @@ Public Class ShopType
 
         Catch ex As Exception
             MessageBox.Show("Could not edit record to shoptype!" & vbNewLine & ex.Message, "EditShopType", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            recordAffect = 0
         End Try
         Return recordAffect
     End Function
@@ -237,6 +239,7 @@ Public Class ShopType
 
         Catch ex As Exception
             MessageBox.Show("Could not edit record to shoptype!" & vbNewLine & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            recordAffect = 0
         End Try
         Return recordAffect
     End Function
@@ -264,6 +267,7 @@ Public Class ShopType
 
         Catch ex As Exception
             MessageBox.Show("Could not delete record out of shoptype!" & vbNewLine & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            recordAffect = 0
         End Try
         Return recordAffect
     End Function
@@ -360,7 +364,7 @@ Public Class ShopType
             MessageBox.Show("Could not read shoptype data!" & vbNewLine & ex.Message, "GetDiscSeq", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
         ' A database null comes back as an empty string instead of raising on ToString.
-        If IsDBNull(oObj) Then Return ""
+        If oObj Is Nothing OrElse IsDBNull(oObj) Then Return ""
         Return oObj.ToString
     End Function
 
