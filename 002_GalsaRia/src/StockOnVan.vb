@@ -116,6 +116,7 @@ Public Class StockOnVan
             recordAffect = Execute_NonQuery()
         Catch ex As Exception
             MessageBox.Show("Could not edit record to StockOnVan!" & vbNewLine & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            recordAffect = 0
         End Try
         EditStockOnVan = recordAffect
     End Function
@@ -124,6 +125,7 @@ Public Class StockOnVan
     ''' Sets OnhandQty to an absolute value. UpdateOnhandQty instead moves it by an amount.
     ''' </summary>
     Public Function AdjustStockOnVan(ByVal record As StockOnVanType) As Short
+        recordAffect = 0
         Try
             cmdText = "UPDATE StockOnVan SET OnhandQty = " & record.OnhandQty
             cmdText = cmdText & " WHERE VanNo = " & CSQ(record.VanNo)
@@ -150,6 +152,7 @@ Public Class StockOnVan
             recordAffect = Execute_NonQuery()
         Catch ex As Exception
             MessageBox.Show("Could not delete record out of StockOnVan!" & vbNewLine & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            recordAffect = 0
         End Try
         DeleteStockOnVan = recordAffect
     End Function
