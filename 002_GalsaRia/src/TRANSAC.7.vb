@@ -275,7 +275,7 @@ Partial Public Class Transac
                         " RefundQty, Price, Amount, VatAmount, NetAmount" & _
                         " FROM RefundDetail" & _
                         " WHERE RefundNo = " & CSQ(iRefundNo) & _
-                        " ORDER BY RefundNo"
+                        " ORDER BY RefundNo, Seq"
             Me.Fill_DataSet(dsDetail, "RefundDetail")
             Return dsDetail
         Catch ex As Exception
