@@ -125,7 +125,7 @@ Partial Public Class Transac
             ' Lists posted type '3' documents whose header discount totals differ from the sum of
             ' their detail average columns, ordered by salesperson then document. These subqueries
             ' match on DocNo only and include free lines, unlike the Get_Detail_Avg functions.
-            cmdText = " SELECT H.DocNo,H.SalesNo,H.TotalAfterDisc" & _
+            cmdText = " SELECT * FROM ( SELECT H.DocNo,H.SalesNo,H.TotalAfterDisc" & _
                         " ,H.CustDisc,H.ShopTypeDisc,H.DiscPerAmt,H.DiscBaht,H.TotalCoupon" & _
                         " ,(SELECT SUM(AvgCustDisc) FROM Transac_Detail WHERE DocNo = H.DocNo) AS Detail_CustDisc" & _
                         " ,(SELECT SUM(AvgShopTypeDisc) FROM Transac_Detail WHERE DocNo = H.DocNo) AS Detail_ShopTypeDisc" & _
@@ -136,7 +136,7 @@ Partial Public Class Transac
                         " WHERE H.TransacType = '3'" & _
                         " AND H.DocStatus = 'P'" & _
                         " AND H.DocDate >= " & CSQ(xFromDocDate) & _
-                        " AND (H.CustDisc <> Detail_CustDisc" & _
+                        " ) H WHERE (H.CustDisc <> Detail_CustDisc" & _
                         " OR H.ShopTypeDisc <> Detail_ShopTypeDisc" & _
                         " OR H.DiscPerAmt <> Detail_DiscPerAmt" & _
                         " OR H.DiscBaht <> Detail_DiscBaht" & _

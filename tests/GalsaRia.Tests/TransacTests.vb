@@ -381,6 +381,16 @@ Public Class TransacTests
     End Sub
 
     <Fact>
+    Public Sub Documents_whose_header_discounts_differ_from_their_lines_are_listed()
+        Clean("T6B-DF")
+        Assert.True(t.Insert_TransacHeader(Hdr("T6B-DF1", "3", "2093/01/01", "P")))
+        Assert.True(t.Insert_TransacHeader(Hdr("T6B-DF2", "3", "2093/01/01", "P")))
+        Exec("UPDATE Transac_Header SET CustDisc = 5, ShopTypeDisc = 0, DiscPerAmt = 0, DiscBaht = 0, TotalCoupon = 0 WHERE DocNo LIKE 'T6B-DF%'",
+             "INSERT INTO Transac_Detail(DocNo,TransacType,Seq,AvgCustDisc,AvgShopTypeDisc,AvgDiscPer,AvgDiscBaht,AvgDiscCoupon) VALUES('T6B-DF1','3',1,5,0,0,0,0),('T6B-DF2','3',1,3,0,0,0,0)")
+        Assert.Equal({"T6B-DF2"}, Codes(t.Select_Transac_Diff(New DataSet, "2093/01/01").Tables("Transac_Header"), "DocNo", "T6B-DF"))
+    End Sub
+
+    <Fact>
     Public Sub Periods_are_read_from_the_year_and_month_of_DocDate()
         Clean("T6B-YM")
         For Each h As Transac.TransacHeaderType In {Hdr("T6B-YM1", "3", "2093/01/10", "P"), Hdr("T6B-YM2", "3", "2093/02/10", "P")}
