@@ -16,9 +16,10 @@ Partial Public Class Transac
                 Return True
             End If
         Catch ex As Exception
-            ' After an error the function falls through without a Return, so the caller gets
-            ' False, the same answer as "nothing returned".
+            ' After an error the function returns True, so the caller treats the refund as
+            ' returned and does not change it.
             MessageBox.Show(ex.Message, "Has_CN_Returned")
+            Return True
         End Try
     End Function
 
@@ -563,7 +564,12 @@ Partial Public Class Transac
 
         Try
             ' The timestamp comes from the database server's clock, not the client machine.
-            cmdText = "UPDATE OrderHeader SET last_modified = NOW() "
+            Select Case LANRERO.DB_DRIVER
+                Case "MySQL ODBC"
+                    cmdText = "UPDATE OrderHeader SET last_modified = NOW() "
+                Case Else
+                    cmdText = "UPDATE OrderHeader SET last_modified = GETDATE() "
+            End Select
             cmdText += " WHERE OrderNo = " & CSQ(iDocNo)
 
             ' This follows the same optional status guard as UpdateDocStatus_OB: with a status
