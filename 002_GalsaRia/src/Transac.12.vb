@@ -313,10 +313,10 @@ Partial Public Class Transac
             cmdText &= " " + CSQ(rOutStanding.CustNo) + ""
             cmdText &= "," + CSQ(rOutStanding.InvNumber) + ""
             cmdText &= "," + CSQ(rOutStanding.InvDate) + ""
-            cmdText &= "," + CStr(rOutStanding.Balance)
-            cmdText &= "," + CStr(rOutStanding.PayTotal)
+            cmdText &= "," + rOutStanding.Balance.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            cmdText &= "," + rOutStanding.PayTotal.ToString(System.Globalization.CultureInfo.InvariantCulture)
             cmdText &= "," + CStr(rOutStanding.Completely)
-            cmdText &= "," + CStr(rOutStanding.TransferAmt)
+            cmdText &= "," + rOutStanding.TransferAmt.ToString(System.Globalization.CultureInfo.InvariantCulture)
             cmdText &= "," + CSQ(rOutStanding.CompanyID) + ""
             cmdText &= "," + CSQ(rOutStanding.BranchCode) + ""
             cmdText &= ")"
