@@ -537,6 +537,7 @@ Partial Public Class Transac
             ' The Export guard means ExportedDate is written only on the first export of a
             ' document.
             cmdText = " UPDATE Transac_Header SET Export = 1 ,ExportedDate = GETDATE()" _
+            & " ,last_modified = last_modified" _
             & " WHERE DocNo = " & CSQ(iDocNo) & " AND TransacType = " & CSQ(iDocType) _
             & " AND (Export = 0 OR Export IS NULL)"
             recordAffect = Execute_NonQuery()

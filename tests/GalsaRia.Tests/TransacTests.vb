@@ -368,6 +368,7 @@ Public Class TransacTests
         Assert.Equal(1, CInt(Scalar("SELECT Export FROM Transac_Header WHERE DocNo = 'T6B-EF1'")))
         ' ExportedDate is written on the first export only.
         Assert.True(t.Export_Document("T6B-EF2", "3"))
+        Assert.False(t.HasTransac_Modified("T6B-EF2", "3", token))
         Exec("UPDATE Transac_Header SET ExportedDate = '2001-01-01 00:00:00' WHERE DocNo = 'T6B-EF2'")
         Assert.True(t.Export_Document("T6B-EF2", "3"))
         Assert.Equal("2001-01-01 00:00:00", CStr(Scalar("SELECT CAST(ExportedDate AS CHAR) FROM Transac_Header WHERE DocNo = 'T6B-EF2'")))
