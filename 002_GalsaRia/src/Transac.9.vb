@@ -187,7 +187,7 @@ Partial Public Class Transac
     Friend Function Select_Header_Lookup(ByRef dsData As DataSet) As DataSet
         Try
             cmdText = " SELECT CONVERT(VARCHAR(10), CAST(DocDate AS DATETIME), 103) As DateDisplay ,DocNo,VanNo,BranchCode,FromVanNo FROM Transac_Header " &
-        "WHERE DocStatus = 'N' AND TransacType =1"
+        "WHERE DocStatus = 'N' AND TransacType ='1'"
             If Filter_Security_Branch(cmdText, False, "") = True Then
                 Call Filter_Security_Sales(cmdText, False, "")
             End If
