@@ -128,6 +128,7 @@ Public Class TripGroup
                 Call Save_Log(CurrentTask, "", cmdText, 0, 0, 0, 1, 0)
             End If
         Catch ex As Exception
+            recordAffect = 0
             MessageBox.Show("Could not delete record out of TripGroup!" & vbNewLine & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
         Return recordAffect
@@ -156,7 +157,7 @@ Public Class TripGroup
             ' Compose the string sentence
             '1 	Group – Group Name, Branch
             cmdText = " SELECT T.GroupCode, T.GroupName FROM TripGroup T LEFT JOIN Branch B ON T.BranchCode = B.BranchCode INNER JOIN TripSchedule TS ON T.GroupCode = TS.GroupCode WHERE TS.SalesNo IN (" & xSelectedSalesNo & ")"
-            Filter_Security_Branch(cmdText, True, "T.") ' fnc apply for table have branchcode
+            Filter_Security_Branch(cmdText, False, "T.") ' fnc apply for table have branchcode
             cmdText += " ORDER BY T.GroupCode"
             ' Execute the command to get data return
             Fill_DataSet(dsData, "TripGroup")
@@ -313,6 +314,7 @@ Public Class TripGroup
             End If
         Catch ex As Exception
             result = False
+            MessageBox.Show(ex.Message, "Exist_TripGroup", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
         Return result
     End Function
