@@ -200,6 +200,8 @@ Public Class TripSchedule
             End If
         Catch ex As Exception
             IsExistTripSchedule = False
+            _ERR = ex.Message
+            MessageBox.Show("Could not read TripSchedule data!" & vbCrLf & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Function
     Friend Function Update_TripGroupMember_last_modified(ByVal xGroupCode As String) As Boolean
