@@ -24,7 +24,7 @@ Public Class Amphur
             Return _ERR
         End Get
         Set(ByVal Value As String)
-            _ERR = ""
+            _ERR = Value
         End Set
     End Property
 

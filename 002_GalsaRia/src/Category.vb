@@ -7,7 +7,7 @@ Public Class Category : Inherits Database
             Return _ERR
         End Get
         Set(ByVal Value As String)
-            _ERR = ""
+            _ERR = Value
             End Set
         End Property
 

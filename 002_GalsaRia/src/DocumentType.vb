@@ -8,7 +8,7 @@ Public Class DocumentType
             Return _ERR
         End Get
         Set(ByVal Value As String)
-            _ERR = ""
+            _ERR = Value
         End Set
     End Property
 

@@ -54,7 +54,7 @@ Public Class Product
             Return _ERR
         End Get
         Set(ByVal value As String)
-            _ERR = ""
+            _ERR = value
         End Set
     End Property
 

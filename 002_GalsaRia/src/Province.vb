@@ -20,7 +20,7 @@ Public Class Province
             Return _ERR
         End Get
         Set(ByVal Value As String)
-            _ERR = ""
+            _ERR = Value
         End Set
     End Property
     Private _ERR As String

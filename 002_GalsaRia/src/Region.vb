@@ -18,7 +18,7 @@ Public Class Region
             Return _ERR
         End Get
         Set(ByVal Value As String)
-            _ERR = ""
+            _ERR = Value
         End Set
     End Property
     Private _ERR As String

@@ -8,7 +8,7 @@ Public Class TripGroup
             Return _ERR
         End Get
         Set(ByVal value As String)
-            _ERR = ""
+            _ERR = value
         End Set
     End Property
 

@@ -20,7 +20,7 @@ Public Class UnitOfItem
             Return _ERR
         End Get
         Set(ByVal value As String)
-            _ERR = ""
+            _ERR = value
         End Set
     End Property
 
@@ -53,13 +53,15 @@ Public Class UnitOfItem
             cmdText &= " VALUES("
             cmdText &= CSQ(record.ItemCode)
             cmdText &= "," & CSQ(record.UnitCode)
-            cmdText &= ", " & record.UnitFactor
-            cmdText &= ", " & record.UnitPrice
-            cmdText &= ", " & record.UnitCost
+            cmdText &= ", " & record.UnitFactor.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            cmdText &= ", " & record.UnitPrice.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            cmdText &= ", " & record.UnitCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
             cmdText &= ")"
             recordAffect = Execute_NonQuery()
             If recordAffect > 0 Then LANRERO.Save_Log(LANRERO.CurrentTask, "", cmdText, 0, 1, 0, 0, 0)
         Catch ex As Exception
+            recordAffect = 0
+            MessageBox.Show("Could not add new record to UnitOfItem table!" & vbCrLf & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
         Return recordAffect
 

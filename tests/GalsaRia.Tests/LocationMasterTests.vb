@@ -67,7 +67,7 @@ Public Class LocationMasterTests
         Assert.True(p.EditProvince_Import(rec))
         Assert.Equal("Phrae", p.GetProvinceDesc("i4aP2"))
         p.ERR = "anything"
-        Assert.Equal("", p.ERR)
+        Assert.Equal("anything", p.ERR)
         Assert.False(p.EditProvince_Import(New Province.ProvinceType With {.ProvCode = "i4aP9", .ProvDesc = "x"}))
         Assert.True(p.DeleteProvince_Import("i4aP2"))
         Assert.True(p.DeleteProvince_Import("i4aP2"))
