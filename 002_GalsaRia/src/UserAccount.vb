@@ -258,9 +258,12 @@ Public Class UserAccount
     ''' <remarks></remarks>
     Friend Function Get_UserAccountID(ByVal iEmpCode As String) As String
         Try
+            _ERR = ""
             cmdText = " SELECT DISTINCT UserID FROM UserAccount WHERE RTRIM(EmpCode) = " & CSQ(iEmpCode.Trim) & " ORDER BY UserID"
             Return Execute_Scalar_String()
         Catch ex As Exception
+            _ERR = ex.Message
+            MessageBox.Show(ex.Message, "Get_UserAccountID", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return ""
         End Try
     End Function
