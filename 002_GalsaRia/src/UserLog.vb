@@ -53,14 +53,14 @@ Public Class UserLog
 #Region " ======= Save_UserLog ================================================================================= "
 
     ''' <summary>
-    ''' IsRecord picks the statement: True rewrites existing rows, False inserts a new one. Returns
+    ''' IsRecord picks the statement: True rewrites the existing row, False inserts a new one. Returns
     ''' True only when at least one row was affected. Errors are shown in a message box and give
     ''' False.
     ''' </summary>
     Friend Function Save_UserLog(ByVal rUserLog As UserLogRecord) As Boolean
         Try
-            ' The UPDATE matches on trimmed UserID alone, so every log row of that user gets these
-            ' values. Seq plays no part in the match.
+            ' The UPDATE matches on trimmed UserID and Seq, so only the one log row identified by
+            ' Seq gets these values.
             If rUserLog.IsRecord Then
                 Me.cmdText = " UPDATE UserLOG SET" & _
                                 " LogDate = " & CSQ(rUserLog.LogDate) & "" & _
@@ -76,7 +76,8 @@ Public Class UserLog
                                 ",Deleted = " & rUserLog.Deleted & "" & _
                                 ",Approved = " & rUserLog.Approved & "" & _
                                 ",Status = " & CSQ(rUserLog.Status) & "" & _
-                                " WHERE RTRIM(UserID) = " & CSQ(rUserLog.UserID.Trim)
+                                " WHERE RTRIM(UserID) = " & CSQ(rUserLog.UserID.Trim) & _
+                                " AND Seq = " & rUserLog.Seq
             Else
                 ' Seq is not in the column list, so it is never written here. UserID is trimmed
                 ' before it is stored.
