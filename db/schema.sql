@@ -17,7 +17,7 @@ CREATE TABLE SystemConf (
   PRIMARY KEY (Seq, PropertyName)
 );
 
--- Master data i4a (Province.vb, Amphur.vb, Region.vb, Area.vb, ProductClass.vb, Category.vb, Unit.vb, UnitOfItem.vb)
+-- Master data (Province.vb, Amphur.vb, Region.vb, Area.vb, ProductClass.vb, Category.vb, Unit.vb, UnitOfItem.vb)
 CREATE TABLE Province (
   ProvCode VARCHAR(20) NOT NULL PRIMARY KEY,
   ProvDesc VARCHAR(100), AreaCode VARCHAR(20)
@@ -386,7 +386,7 @@ CREATE TABLE OrderHistory_del (
   OrderQty DOUBLE, StockQty DOUBLE
 );
 
--- i7 settings, staff and users (SysConf.vb, Sales.vb, UserAccount.vb, GroupAccount.vb, mdlFunction.vb)
+-- Settings, staff and users (SysConf.vb, Sales.vb, UserAccount.vb, GroupAccount.vb, mdlFunction.vb)
 CREATE TABLE SysConf (
   VATTYPE VARCHAR(10), TaxRate DOUBLE DEFAULT 0, SaftyFactor DOUBLE DEFAULT 0, Password VARCHAR(50),
   TargetType VARCHAR(10), PromBy VARCHAR(10),
@@ -465,7 +465,7 @@ CREATE TABLE GroupPermission (
 
 CREATE TABLE Menu (MenuID VARCHAR(20) PRIMARY KEY, Visible SMALLINT DEFAULT 1);
 
--- Products, price lists, trips, shop types, documents i4b (Product.vb, PriceList.vb, DataStructures.vb, TripGroup.vb, TripSchedule.vb, ShopType.vb, DocumentType.vb, DocNumber.vb)
+-- Products, price lists, trips, shop types, documents (Product.vb, PriceList.vb, DataStructures.vb, TripGroup.vb, TripSchedule.vb, ShopType.vb, DocumentType.vb, DocNumber.vb)
 -- AddProduct_Import omits SuperSKU, Exported and ExportedDate: the "not set" and "not exported" filters accept NULL.
 CREATE TABLE Item (
   ItemCode VARCHAR(30) NOT NULL PRIMARY KEY,

@@ -2,7 +2,7 @@ Imports System.IO
 
 Public Class ImportDataTests
     Implements IDisposable
-    Private ReadOnly _Dir As String = Path.Combine(Path.GetTempPath(), "i7import-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _Dir As String = Path.Combine(Path.GetTempPath(), "import-" & Guid.NewGuid().ToString("N"))
 
     Public Sub New()
         Connect()

@@ -2,8 +2,8 @@ Public Class TripAndDocumentTests
     Public Sub New()
         Connect()
         LoginAsAdmin()
-        Exec("DELETE FROM Branch WHERE BranchCode IN ('i4bB1', 'i4bB2')",
-            "INSERT INTO Branch(BranchCode, BranchName, CompanyID) VALUES('i4bB1', 'Branch One', 'i4bCO1'), ('i4bB2', 'Branch Two', 'i4bCO2')")
+        Exec("DELETE FROM Branch WHERE BranchCode IN ('prdB1', 'prdB2')",
+            "INSERT INTO Branch(BranchCode, BranchName, CompanyID) VALUES('prdB1', 'Branch One', 'prdCO1'), ('prdB2', 'Branch Two', 'prdCO2')")
     End Sub
 
     Private Shared Function Group(ByVal code As String, ByVal name As String, ByVal branch As String) As TripGroup.TripGroupType
@@ -12,97 +12,97 @@ Public Class TripAndDocumentTests
 
     <Fact>
     Public Sub TripGroup_add_read_edit_lookup_and_delete()
-        Exec("DELETE FROM TripGroup WHERE GroupCode = 'i4bT1'", "DELETE FROM Customer WHERE CustNo = 'i4bCU2'",
-            "INSERT INTO Customer(CustNo, GroupCode) VALUES('i4bCU2', 'i4bT1')")
+        Exec("DELETE FROM TripGroup WHERE GroupCode = 'prdT1'", "DELETE FROM Customer WHERE CustNo = 'prdCU2'",
+            "INSERT INTO Customer(CustNo, GroupCode) VALUES('prdCU2', 'prdT1')")
         Dim tg As New TripGroup
-        Assert.True(tg.AddTripGroup(Group("i4bT1", "North", "i4bB1")))
-        Dim row As DataRow = tg.GetTripGroup("i4bT1").Rows(0)
+        Assert.True(tg.AddTripGroup(Group("prdT1", "North", "prdB1")))
+        Dim row As DataRow = tg.GetTripGroup("prdT1").Rows(0)
         Assert.Equal("North", row("GroupName"))
         Assert.Equal("Branch One", row("BranchName"))
-        Assert.True(tg.EditTripGroup(Group("i4bT1", "North 2", "i4bB2")))
-        Assert.Equal("North 2", tg.GetGroupName("i4bT1"))
-        Assert.Equal("i4bB2", tg.GetGroupBranch("i4bT1"))
-        Assert.Equal("i4bCO2", tg.GetGroupBranchCompany("i4bB2"))
-        Assert.Equal("i4bCO2", tg.GetCompanyID_byBranchCode("i4bB2"))
-        Assert.Equal({"i4bT1"}, Codes(tg.GetTripGroup(), "GroupCode", "i4bT1"))
-        Assert.Equal({"i4bT1"}, Codes(tg.GetTripGroup_Branch("'i4bB2'"), "GroupCode", "i4bT1"))
-        Assert.Equal({"i4bT1"}, Codes(tg.Lookup_TripGroup(New DataSet).Tables("TripGroup"), "GroupCode", "i4bT1"))
+        Assert.True(tg.EditTripGroup(Group("prdT1", "North 2", "prdB2")))
+        Assert.Equal("North 2", tg.GetGroupName("prdT1"))
+        Assert.Equal("prdB2", tg.GetGroupBranch("prdT1"))
+        Assert.Equal("prdCO2", tg.GetGroupBranchCompany("prdB2"))
+        Assert.Equal("prdCO2", tg.GetCompanyID_byBranchCode("prdB2"))
+        Assert.Equal({"prdT1"}, Codes(tg.GetTripGroup(), "GroupCode", "prdT1"))
+        Assert.Equal({"prdT1"}, Codes(tg.GetTripGroup_Branch("'prdB2'"), "GroupCode", "prdT1"))
+        Assert.Equal({"prdT1"}, Codes(tg.Lookup_TripGroup(New DataSet).Tables("TripGroup"), "GroupCode", "prdT1"))
         Dim combo As DataTable = tg.Select_TripGroup_Name_Combobox_SelectALL().Tables("TripGroup")
         Assert.Equal(" #1ALL", combo.Rows(0)("GroupCode"))
-        Assert.Equal({"i4bT1  North 2"}, Codes(combo, "GroupName", "i4bT1"))
+        Assert.Equal({"prdT1  North 2"}, Codes(combo, "GroupName", "prdT1"))
 
-        Assert.True(tg.UpdateBranch_IN_Customer("i4bT1", "i4bB2", "i4bCO2"))
-        Assert.Equal("i4bB2", Scalar("SELECT BranchCode FROM Customer WHERE CustNo = 'i4bCU2'"))
-        Assert.Equal(1, CInt(tg.DeleteTripGroup("i4bT1")))
-        Assert.Equal(0, CInt(tg.IsExist("i4bT1")))
+        Assert.True(tg.UpdateBranch_IN_Customer("prdT1", "prdB2", "prdCO2"))
+        Assert.Equal("prdB2", Scalar("SELECT BranchCode FROM Customer WHERE CustNo = 'prdCU2'"))
+        Assert.Equal(1, CInt(tg.DeleteTripGroup("prdT1")))
+        Assert.Equal(0, CInt(tg.IsExist("prdT1")))
     End Sub
 
     <Fact>
     Public Sub TripGroup_rules_existence_import_errors_and_branch_security()
-        Exec("DELETE FROM TripGroup WHERE GroupCode IN ('i4bT2', 'i4bT3')", "DELETE FROM EmpOfBranch WHERE EmpCode = 'i4bE'",
-            "INSERT INTO EmpOfBranch(EmpCode, BranchCode) VALUES('i4bE', 'i4bB1')")
+        Exec("DELETE FROM TripGroup WHERE GroupCode IN ('prdT2', 'prdT3')", "DELETE FROM EmpOfBranch WHERE EmpCode = 'prdE'",
+            "INSERT INTO EmpOfBranch(EmpCode, BranchCode) VALUES('prdE', 'prdB1')")
         Dim tg As New TripGroup
-        Assert.True(tg.AddTripGroup_Import(Group("i4bT2", "West", "i4bB1")))
-        Assert.False(tg.AddTripGroup_Import(Group("i4bT2", "West", "i4bB1")))
+        Assert.True(tg.AddTripGroup_Import(Group("prdT2", "West", "prdB1")))
+        Assert.False(tg.AddTripGroup_Import(Group("prdT2", "West", "prdB1")))
         Assert.Contains("Duplicate entry", tg.ERR)
-        Assert.True(tg.AddTripGroup(Group("i4bT3", "South", "i4bB2")))
-        Assert.True(tg.EditTripGroup_Import(Group("i4bT2", "West 2", "i4bB1")))
-        Assert.False(tg.EditTripGroup_Import(Group("i4bT9", "None", "i4bB1")))
-        Assert.True(tg.Exist_TripGroup("i4bT2"))
-        Assert.False(tg.Exist_TripGroup("i4bT9"))
+        Assert.True(tg.AddTripGroup(Group("prdT3", "South", "prdB2")))
+        Assert.True(tg.EditTripGroup_Import(Group("prdT2", "West 2", "prdB1")))
+        Assert.False(tg.EditTripGroup_Import(Group("prdT9", "None", "prdB1")))
+        Assert.True(tg.Exist_TripGroup("prdT2"))
+        Assert.False(tg.Exist_TripGroup("prdT9"))
 
         ' A user outside the administrator groups sees the trip groups of his own branches only.
-        mDeclaration.Login_Account = New UserAccount.UserAccountRecord With {.GroupID = "Sales", .UserID = "i4bU", .EmpCode = "i4bE"}
+        mDeclaration.Login_Account = New UserAccount.UserAccountRecord With {.GroupID = "Sales", .UserID = "prdU", .EmpCode = "prdE"}
         Try
-            Dim mine As String() = Codes(tg.Lookup_TripGroup(New DataSet).Tables("TripGroup"), "GroupCode", "i4bT")
-            Assert.Contains("i4bT2", mine)
-            Assert.DoesNotContain("i4bT3", mine)
-            Assert.DoesNotContain("i4bT3", Codes(tg.GetTripGroup(), "GroupCode", "i4bT"))
+            Dim mine As String() = Codes(tg.Lookup_TripGroup(New DataSet).Tables("TripGroup"), "GroupCode", "prdT")
+            Assert.Contains("prdT2", mine)
+            Assert.DoesNotContain("prdT3", mine)
+            Assert.DoesNotContain("prdT3", Codes(tg.GetTripGroup(), "GroupCode", "prdT"))
         Finally
             LoginAsAdmin()
         End Try
-        Assert.Contains("i4bT3", Codes(tg.GetTripGroup(), "GroupCode", "i4bT"))
+        Assert.Contains("prdT3", Codes(tg.GetTripGroup(), "GroupCode", "prdT"))
     End Sub
 
     Private Shared Function Visit(ByVal group As String, ByVal day As String) As TripSchedule.TripScheduleType
-        Return New TripSchedule.TripScheduleType With {.SalesNo = "i4bS1", .GroupCode = group, .VisitDate = day}
+        Return New TripSchedule.TripScheduleType With {.SalesNo = "prdS1", .GroupCode = group, .VisitDate = day}
     End Function
 
     <Fact>
     Public Sub TripSchedule_add_read_and_delete_visits()
-        Exec("DELETE FROM TripSchedule WHERE SalesNo = 'i4bS1'", "DELETE FROM TripGroup WHERE GroupCode IN ('i4bT5', 'i4bT6')",
-            "DELETE FROM TripGroupMember WHERE GroupCode = 'i4bT5'",
-            "INSERT INTO TripGroup(GroupCode, GroupName) VALUES('i4bT5', 'East')", "INSERT INTO TripGroupMember(GroupCode) VALUES('i4bT5')")
+        Exec("DELETE FROM TripSchedule WHERE SalesNo = 'prdS1'", "DELETE FROM TripGroup WHERE GroupCode IN ('prdT5', 'prdT6')",
+            "DELETE FROM TripGroupMember WHERE GroupCode = 'prdT5'",
+            "INSERT INTO TripGroup(GroupCode, GroupName) VALUES('prdT5', 'East')", "INSERT INTO TripGroupMember(GroupCode) VALUES('prdT5')")
         Dim ts As New TripSchedule
-        Assert.True(ts.AddTripSchedule(Visit("i4bT5", "2024-03-04")))
-        Assert.True(ts.AddTripSchedule(Visit("i4bT5", "2024-03-11")))
-        Assert.True(ts.AddTripSchedule_Import(Visit("i4bT6", "2024-03-04")))
-        Assert.False(ts.AddTripSchedule_Import(Visit("i4bT6", "2024-03-04")))
+        Assert.True(ts.AddTripSchedule(Visit("prdT5", "2024-03-04")))
+        Assert.True(ts.AddTripSchedule(Visit("prdT5", "2024-03-11")))
+        Assert.True(ts.AddTripSchedule_Import(Visit("prdT6", "2024-03-04")))
+        Assert.False(ts.AddTripSchedule_Import(Visit("prdT6", "2024-03-04")))
         Assert.Contains("Duplicate entry", ts.ERR)
-        Assert.True(ts.IsExistTripSchedule("i4bS1", "i4bT5", "2024-03-11"))
-        Assert.False(ts.IsExistTripSchedule("i4bS1", "i4bT6", "2024-03-11"))
+        Assert.True(ts.IsExistTripSchedule("prdS1", "prdT5", "2024-03-11"))
+        Assert.False(ts.IsExistTripSchedule("prdS1", "prdT6", "2024-03-11"))
 
-        Assert.Equal(3, ts.GetTripSchedule("i4bS1").Rows.Count)
-        Dim days As DataTable = ts.GetVisitDate("i4bS1")
+        Assert.Equal(3, ts.GetTripSchedule("prdS1").Rows.Count)
+        Dim days As DataTable = ts.GetVisitDate("prdS1")
         Assert.Equal({"2024-03-11", "2024-03-04"}, Codes(days, "VisitDate", "2024"))
         Assert.Equal("11/03/2024", days.Rows(0)("VisitDateDisplay"))
-        Assert.Equal(1, ts.GetVisitDate("i4bS1", "i4bT6").Rows.Count)
-        Dim named As DataTable = ts.GetTripScheduleBySalesNo("i4bS1")
-        Assert.Equal({"i4bT5", "i4bT5"}, Codes(named, "GroupCode"))
+        Assert.Equal(1, ts.GetVisitDate("prdS1", "prdT6").Rows.Count)
+        Dim named As DataTable = ts.GetTripScheduleBySalesNo("prdS1")
+        Assert.Equal({"prdT5", "prdT5"}, Codes(named, "GroupCode"))
         Assert.Equal("East", named.Rows(0)("GroupName"))
-        Assert.Equal(1, ts.GetTripScheduleBySalesNo_GroupBy_TripGroup("i4bS1").Rows.Count)
-        Assert.Equal({"i4bT5", "i4bT6"}, Codes(ts.GetTripScheduleByVisitDate("i4bS1", "2024-03-04"), "GroupCode"))
-        Assert.Equal({"i4bT5"}, Codes(ts.GetTripScheduleLongTime("i4bS1", "2024-03-05", "2024-03-31"), "GroupCode"))
+        Assert.Equal(1, ts.GetTripScheduleBySalesNo_GroupBy_TripGroup("prdS1").Rows.Count)
+        Assert.Equal({"prdT5", "prdT6"}, Codes(ts.GetTripScheduleByVisitDate("prdS1", "2024-03-04"), "GroupCode"))
+        Assert.Equal({"prdT5"}, Codes(ts.GetTripScheduleLongTime("prdS1", "2024-03-05", "2024-03-31"), "GroupCode"))
 
-        Assert.True(ts.Update_TripSchedule_last_modified("i4bT6"))
-        Assert.True(ts.Update_TripGroup_last_modified("i4bT5"))
-        Assert.True(ts.Update_TripGroupMember_last_modified("i4bT5"))
-        Assert.False(IsDBNull(Scalar("SELECT last_modified FROM TripSchedule WHERE SalesNo = 'i4bS1' AND GroupCode = 'i4bT6'")))
+        Assert.True(ts.Update_TripSchedule_last_modified("prdT6"))
+        Assert.True(ts.Update_TripGroup_last_modified("prdT5"))
+        Assert.True(ts.Update_TripGroupMember_last_modified("prdT5"))
+        Assert.False(IsDBNull(Scalar("SELECT last_modified FROM TripSchedule WHERE SalesNo = 'prdS1' AND GroupCode = 'prdT6'")))
 
-        Assert.Equal(1, CInt(ts.DeleteTripSchedule("i4bS1", "i4bT5", "2024-03-04")))
-        Assert.Equal(1, CInt(ts.DeleteTripSchedule("i4bS1", "2024-03-11")))
-        Assert.Equal(1, CInt(ts.DeleteTripSchedule_TripGroup("i4bS1", "i4bT6")))
-        Assert.Equal(0, CInt(ts.DeleteTripSchedule("i4bS1")))
+        Assert.Equal(1, CInt(ts.DeleteTripSchedule("prdS1", "prdT5", "2024-03-04")))
+        Assert.Equal(1, CInt(ts.DeleteTripSchedule("prdS1", "2024-03-11")))
+        Assert.Equal(1, CInt(ts.DeleteTripSchedule_TripGroup("prdS1", "prdT6")))
+        Assert.Equal(0, CInt(ts.DeleteTripSchedule("prdS1")))
     End Sub
 
     Private Shared Function Shop(ByVal code As String, ByVal name As String) As ShopType.ShopTypeType
@@ -112,75 +112,75 @@ Public Class TripAndDocumentTests
 
     <Fact>
     Public Sub ShopType_add_read_edit_lookup_and_delete()
-        Exec("DELETE FROM ShopType WHERE ShopTypeCode = 'i4bSH1'", "DELETE FROM DiscSeqHeader WHERE DiscSeq = 'i4bSH1'")
+        Exec("DELETE FROM ShopType WHERE ShopTypeCode = 'prdSH1'", "DELETE FROM DiscSeqHeader WHERE DiscSeq = 'prdSH1'")
         Dim st As New ShopType
-        Dim rec As ShopType.ShopTypeType = Shop("i4bSH1", "Mini mart")
+        Dim rec As ShopType.ShopTypeType = Shop("prdSH1", "Mini mart")
         Assert.Equal(1, CInt(st.AddShopType(rec)))
-        Dim row As DataRow = st.GetShopTypeByShopTypeCode("i4bSH1").Tables("ShopType").Rows(0)
+        Dim row As DataRow = st.GetShopTypeByShopTypeCode("prdSH1").Tables("ShopType").Rows(0)
         Assert.Equal("Mini mart", row("ShopTypeName"))
         Assert.Equal("S3", row("DirectShipPromByGroup3"))
         rec.ShopTypeName = "Mini mart 2" : rec.FreeItemPromByItem2 = "F2"
         Assert.Equal(1, CInt(st.EditShopType(rec)))
-        Assert.Equal("Mini mart 2", st.GetShopTypeName("i4bSH1"))
-        Assert.Equal("F2", Scalar("SELECT FreeItemPromByItem2 FROM ShopType WHERE ShopTypeCode = 'i4bSH1'"))
-        Assert.Equal(1, CInt(st.UpdateDiscSeq("i4bSH1", "D9")))
-        Assert.Equal("D9", st.GetDiscSeq("i4bSH1"))
-        Assert.Equal({"i4bSH1"}, Codes(st.GetShopTypeAll().Tables("ShopType"), "ShopTypeCode", "i4bSH1"))
-        Assert.Equal({"i4bSH1  Mini mart 2"}, Codes(st.Select_ShopType_Name_Combobox_SelectALL().Tables("ShopType"), "ShopTypeName", "i4bSH1"))
+        Assert.Equal("Mini mart 2", st.GetShopTypeName("prdSH1"))
+        Assert.Equal("F2", Scalar("SELECT FreeItemPromByItem2 FROM ShopType WHERE ShopTypeCode = 'prdSH1'"))
+        Assert.Equal(1, CInt(st.UpdateDiscSeq("prdSH1", "D9")))
+        Assert.Equal("D9", st.GetDiscSeq("prdSH1"))
+        Assert.Equal({"prdSH1"}, Codes(st.GetShopTypeAll().Tables("ShopType"), "ShopTypeCode", "prdSH1"))
+        Assert.Equal({"prdSH1  Mini mart 2"}, Codes(st.Select_ShopType_Name_Combobox_SelectALL().Tables("ShopType"), "ShopTypeName", "prdSH1"))
         Assert.Equal(" #0Select", st.GetShopType_Name().Tables("ShopType").Rows(0)("ShopTypeCode"))
 
         ' The lookup shows the shop type's own discount sequence header (DiscType 'SH') and whether it is approved.
-        Dim look As DataRow = st.Lookup_Shoptype(New DataSet).Tables("ShopType").Select("ShopTypeCode = 'i4bSH1'")(0)
+        Dim look As DataRow = st.Lookup_Shoptype(New DataSet).Tables("ShopType").Select("ShopTypeCode = 'prdSH1'")(0)
         Assert.Equal("", look("DiscSeq"))
         Assert.Equal(0, CInt(look("Approved")))
-        Exec("INSERT INTO DiscSeqHeader(DiscSeq, DiscType, Approved) VALUES('i4bSH1', 'SH', 1)")
-        look = st.Lookup_Shoptype(New DataSet).Tables("ShopType").Select("ShopTypeCode = 'i4bSH1'")(0)
-        Assert.Equal("i4bSH1", look("DiscSeq"))
+        Exec("INSERT INTO DiscSeqHeader(DiscSeq, DiscType, Approved) VALUES('prdSH1', 'SH', 1)")
+        look = st.Lookup_Shoptype(New DataSet).Tables("ShopType").Select("ShopTypeCode = 'prdSH1'")(0)
+        Assert.Equal("prdSH1", look("DiscSeq"))
         Assert.Equal(1, CInt(look("Approved")))
-        Assert.True(st.Get_Approved("i4bSH1"))
+        Assert.True(st.Get_Approved("prdSH1"))
 
-        Assert.Equal(1, CInt(st.DeleteShopType("i4bSH1")))
-        Assert.False(st.Exist_ShopType("i4bSH1"))
+        Assert.Equal(1, CInt(st.DeleteShopType("prdSH1")))
+        Assert.False(st.Exist_ShopType("prdSH1"))
     End Sub
 
     <Fact>
     Public Sub ShopType_rules_trimmed_existence_and_import_variants()
-        Exec("DELETE FROM ShopType WHERE ShopTypeCode = 'i4bSH2'")
+        Exec("DELETE FROM ShopType WHERE ShopTypeCode = 'prdSH2'")
         Dim st As New ShopType
-        Assert.True(st.AddShopType_Import(Shop("i4bSH2", "Grocery")))
-        Assert.False(st.AddShopType_Import(Shop("i4bSH2", "Grocery")))
+        Assert.True(st.AddShopType_Import(Shop("prdSH2", "Grocery")))
+        Assert.False(st.AddShopType_Import(Shop("prdSH2", "Grocery")))
         Assert.Contains("Duplicate entry", st.ERR)
-        Assert.True(st.Exist_ShopType(" i4bSH2 "))
-        Dim renamed As New ShopType.ShopTypeType With {.ShopTypeCode = "i4bSH2", .ShopTypeName = "Grocery 2", .DiscSeq = "X"}
+        Assert.True(st.Exist_ShopType(" prdSH2 "))
+        Dim renamed As New ShopType.ShopTypeType With {.ShopTypeCode = "prdSH2", .ShopTypeName = "Grocery 2", .DiscSeq = "X"}
         Assert.True(st.EditShopType_Import(renamed))
-        Assert.Equal("Grocery 2", st.GetShopTypeName("i4bSH2"))
-        Assert.Equal("D1", st.GetDiscSeq("i4bSH2"))
+        Assert.Equal("Grocery 2", st.GetShopTypeName("prdSH2"))
+        Assert.Equal("D1", st.GetDiscSeq("prdSH2"))
         renamed.ShopTypeName = "Grocery 3"
         Assert.Equal(1, CInt(st.EditShopTypeForImport(renamed)))
-        Assert.False(st.EditShopType_Import(Shop("i4bSH9", "None")))
-        Assert.Equal(0, CInt(st.UpdateDiscSeq("i4bSH9", "D2")))
-        Assert.True(st.DeleteShopType_Import("i4bSH9"))
-        Assert.True(st.DeleteShopType_Import("i4bSH2"))
-        Assert.False(st.Exist_ShopType("i4bSH2"))
+        Assert.False(st.EditShopType_Import(Shop("prdSH9", "None")))
+        Assert.Equal(0, CInt(st.UpdateDiscSeq("prdSH9", "D2")))
+        Assert.True(st.DeleteShopType_Import("prdSH9"))
+        Assert.True(st.DeleteShopType_Import("prdSH2"))
+        Assert.False(st.Exist_ShopType("prdSH2"))
     End Sub
 
     <Fact>
     Public Sub DocumentType_add_check_update_and_import()
-        Exec("DELETE FROM DocumentType WHERE DocumentTypeCode IN ('i4bD1', 'i4bD2')")
+        Exec("DELETE FROM DocumentType WHERE DocumentTypeCode IN ('prdD1', 'prdD2')")
         Dialogs.Shown()
         Dim dt As New DocumentType
-        Dim rec As New DocumentType.DocumentTypeType With {.DocumentTypeCode = "i4bD1", .DocumentTypeName = "Invoice", .WHSRef = "W1"}
+        Dim rec As New DocumentType.DocumentTypeType With {.DocumentTypeCode = "prdD1", .DocumentTypeName = "Invoice", .WHSRef = "W1"}
         Assert.True(dt.AddDocumentType(rec))
-        Assert.True(dt.IsExistDocumentType("i4bD1"))
-        Assert.False(dt.IsExistDocumentType("i4bD9"))
+        Assert.True(dt.IsExistDocumentType("prdD1"))
+        Assert.False(dt.IsExistDocumentType("prdD9"))
         rec.DocumentTypeName = "Tax invoice" : rec.WHSRef = "W2"
         Assert.True(dt.Update_DocumentType(rec))
-        Dim row As DataRow = Query("SELECT * FROM DocumentType WHERE DocumentTypeCode = 'i4bD1'").Rows(0)
+        Dim row As DataRow = Query("SELECT * FROM DocumentType WHERE DocumentTypeCode = 'prdD1'").Rows(0)
         Assert.Equal("Tax invoice", row("DocumentTypeName"))
         Assert.Equal("W2", row("WHSRef"))
-        Assert.False(dt.Update_DocumentType(New DocumentType.DocumentTypeType With {.DocumentTypeCode = "i4bD9"}))
+        Assert.False(dt.Update_DocumentType(New DocumentType.DocumentTypeType With {.DocumentTypeCode = "prdD9"}))
         Assert.False(dt.AddDocumentType(rec))
-        Assert.True(dt.AddDocumentType_Import(New DocumentType.DocumentTypeType With {.DocumentTypeCode = "i4bD2", .DocumentTypeName = "Return"}))
+        Assert.True(dt.AddDocumentType_Import(New DocumentType.DocumentTypeType With {.DocumentTypeCode = "prdD2", .DocumentTypeName = "Return"}))
         Assert.False(dt.AddDocumentType_Import(rec))
         Assert.Empty(Dialogs.Shown())
     End Sub
@@ -242,9 +242,9 @@ Public Class TripAndDocumentTests
 
     <Fact>
     Public Sub TripSchedule_of_one_group_shows_its_visit_dates_day_first()
-        Exec("DELETE FROM TripSchedule WHERE SalesNo = 'i4bS2'", "INSERT INTO TripSchedule(SalesNo, GroupCode, VisitDate)" &
-            " VALUES('i4bS2', 'i4bT7', '2024-03-11'), ('i4bS2', 'i4bT7', '2024-03-04'), ('i4bS2', 'i4bT8', '2024-03-05')")
-        Assert.Equal({"04/03/2024", "11/03/2024"}, Col(New TripSchedule().GetTripSchedule("i4bS2", "i4bT7"), "VisitDateDisplay"))
+        Exec("DELETE FROM TripSchedule WHERE SalesNo = 'prdS2'", "INSERT INTO TripSchedule(SalesNo, GroupCode, VisitDate)" &
+            " VALUES('prdS2', 'prdT7', '2024-03-11'), ('prdS2', 'prdT7', '2024-03-04'), ('prdS2', 'prdT8', '2024-03-05')")
+        Assert.Equal({"04/03/2024", "11/03/2024"}, Col(New TripSchedule().GetTripSchedule("prdS2", "prdT7"), "VisitDateDisplay"))
     End Sub
 
     <Fact>
