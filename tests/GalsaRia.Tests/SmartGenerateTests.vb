@@ -81,7 +81,7 @@ Public Class SmartGenerateTests
     End Function
 
     <Fact>
-    Public Sub P1_the_program_reads_DBConnect_ini_connects_and_logs_appadmin_in()
+    Public Sub The_program_reads_DBConnect_ini_connects_and_logs_appadmin_in()
         Exec("DELETE FROM UserLog WHERE UserID = 'appadmin'")
         LANRERO.DB_DRIVER = ""
         Dim driver As String
@@ -96,7 +96,7 @@ Public Class SmartGenerateTests
     End Sub
 
     <Fact>
-    Public Sub P1_with_ConnStrDB_empty_the_program_ends_without_connecting()
+    Public Sub With_ConnStrDB_empty_the_program_ends_without_connecting()
         Exec("DELETE FROM UserLog WHERE UserID = 'appadmin'")
         LANRERO.ConnectionString = ""
         Dialogs.Shown()
@@ -106,7 +106,7 @@ Public Class SmartGenerateTests
     End Sub
 
     <Fact>
-    Public Sub P2_the_program_rebuilds_the_call_card()
+    Public Sub The_program_rebuilds_the_call_card()
         Exec("INSERT INTO OrderHistory(CustNo,ItemCode) VALUES('SGP-old','X')")
         NewCustomers("SGP", "SGP1", "SGP2")
         AddInvoice("SGP-I1", "SGP1", "2026/03/01", 100, "A:2 B:1")
