@@ -234,7 +234,7 @@ CREATE TABLE StockOnVan (
   PRIMARY KEY (VanNo, ItemCode)
 );
 
--- Sales documents (Transac.vb, Transac.2.vb ... Transac.12.vb, TRANSAC.7.vb)
+-- Sales documents (Transac*.vb)
 CREATE TABLE Transac_Header (
   DocNo VARCHAR(30) NOT NULL, TransacType VARCHAR(2) NOT NULL,
   DocDate VARCHAR(10), DocTime VARCHAR(8), ShipDate VARCHAR(10),
