@@ -281,15 +281,14 @@ Public Class PaymentHeader
             Case "rbsadmin", "admin", "administrator", "administrators"
             Case Else
 
-               ' The caller passes True only when the query has no WHERE clause yet, so the
-               ' condition opens one instead of being joined with AND.
-               If WHERE_Condition AndAlso Login_Account.UserID.Trim <> "" AndAlso Login_Account.EmpCode.Trim <> "" Then
-                  icmdtext &= " WHERE"
-               ElseIf Login_Account.UserID.Trim <> "" AndAlso Login_Account.EmpCode.Trim <> "" Then
-                  icmdtext &= " AND"
-               End If
-
                If Login_Account.UserID.Trim <> "" AndAlso Login_Account.EmpCode.Trim <> "" Then
+                  ' The caller passes True only when the query has no WHERE clause yet, so the
+                  ' condition opens one instead of being joined with AND.
+                  If WHERE_Condition Then
+                     icmdtext &= " WHERE"
+                  Else
+                     icmdtext &= " AND"
+                  End If
                   ' Only rows in branches linked to the user's employee code in EmpOfBranch are
                   ' kept.
                   icmdtext &= " BranchCode IN (SELECT DISTINCT BranchCode FROM EmpOfBranch WHERE EmpCode = " & _
@@ -309,13 +308,12 @@ Public Class PaymentHeader
             Case "rbsadmin", "admin", "administrator", "administrators"
             Case Else
 
-               If WHERE_Condition AndAlso Login_Account.UserID.Trim <> "" AndAlso Login_Account.EmpCode.Trim <> "" Then
-                  icmdtext &= " WHERE"
-               ElseIf Login_Account.UserID.Trim <> "" AndAlso Login_Account.EmpCode.Trim <> "" Then
-                  icmdtext &= " AND"
-               End If
-
                If Login_Account.UserID.Trim <> "" AndAlso Login_Account.EmpCode.Trim <> "" Then
+                  If WHERE_Condition Then
+                     icmdtext &= " WHERE"
+                  Else
+                     icmdtext &= " AND"
+                  End If
                   ' The user sees their own payments and those of staff whose ManagerNo is their
                   ' code. Staff further down the chain are not included.
                   icmdtext &= " SalesNo IN (SELECT DISTINCT EmpCode FROM Employee WHERE EmpCode = " & _

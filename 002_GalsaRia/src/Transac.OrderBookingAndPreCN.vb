@@ -564,12 +564,8 @@ Partial Public Class Transac
 
         Try
             ' The timestamp comes from the database server's clock, not the client machine.
-            Select Case LANRERO.DB_DRIVER
-                Case "MySQL ODBC"
-                    cmdText = "UPDATE OrderHeader SET last_modified = NOW() "
-                Case Else
-                    cmdText = "UPDATE OrderHeader SET last_modified = GETDATE() "
-            End Select
+            ' Execute_NonQuery turns GETDATE() into NOW() for MySQL.
+            cmdText = "UPDATE OrderHeader SET last_modified = GETDATE() "
             cmdText += " WHERE OrderNo = " & CSQ(iDocNo)
 
             ' This follows the same optional status guard as UpdateDocStatus_OB: with a status
