@@ -134,17 +134,17 @@ Public Class CV
         Return (__Result)
     End Function
 
-    'คืนค่าวันที่ในรูปแบบ "YYYY/MM/DD"
+    'คืนค่าวันที่ในรูปแบบ "YY/MM/DD"
     Public Shared Function StringDateEN_YYMMDD(ByVal value As Date, ByVal Split As String) As String
         Dim __Result As String = ""
         Try
             If IsDBNull(value) OrElse value = Nothing Then Return ("")
 
-            Dim __YYYY As String = value.Year.ToString("00")
+            Dim __YY As String = (value.Year Mod 100).ToString("00")
             Dim __MM As String = value.Month.ToString("00")
             Dim __DD As String = value.Day.ToString("00")
 
-            __Result = __YYYY & Split & __MM & Split & __DD
+            __Result = __YY & Split & __MM & Split & __DD
         Catch ex As Exception
             __Result = ""
         End Try
@@ -355,6 +355,9 @@ Public Class CV
                 ' fixes the place. In "123.45" the 2 is read with MyNumber 23.45, which lands in
                 ' the tens range below.
                 MyNumber = CDbl(MyStrTemp)
+                ' From ten million up, the digits at and above the millions are read as their own
+                ' number (12,000,000 as 12) and "ล้าน" follows the millions digit, even a 0.
+                If Money >= 10000000 AndAlso Len(MyStrTemp) >= 10 Then MyNumber = Fix(MyNumber / 1000000)
                 If MyCh <> "0" Then
                     ' A minus sign matches no string Case and is then compared with the numeric
                     ' Cases, whose conversion throws, so negative amounts end in the Catch.
@@ -409,6 +412,7 @@ Public Class CV
                             Mystr &= "สิบ"
                     End Select
                 End If
+                If Money >= 10000000 AndAlso Len(MyStrTemp) = 10 Then Mystr &= "ล้าน"
                 MyStrTemp = Microsoft.VisualBasic.Right(MyDigit, L - I)
             Next I
 
@@ -570,6 +574,9 @@ Public Class CV
             Dim mAmount As String = Format(pAmount, "####.00")
             Dim mDecimal As String = Mid(mAmount, Len(mAmount) - 1, 2)
             mAmount = Mid(mAmount, 1, Len(mAmount) - 3)
+            ' Below one baht the format leaves no baht digits (0.5 → ".50"), so only the satang
+            ' are read: "ห้าสิบสตางค์".
+            If mAmount = "" Then StringThaiBaht = NumberToText(CDbl(mDecimal)) & "สตางค์" : Exit Function
             StringThaiBaht = NumberToText(CType(mAmount, Double))
             ' An empty result here means NumberToText failed, and the result stays "" with no baht
             ' suffix.
@@ -636,11 +643,11 @@ Public Class CV
                                 mTmpNumber_NumberText = mNumber(CInt(mTmpNumber_Number)) & mDigit(mDigitPos)
                             End If
                         End If
-                        ' If this digit is 0, the number has three or more digits and the units
-                        ' digit (kept in mTmpNumber) is 1, the text built so far is replaced with
-                        ' "หนึ่ง". So 101 reads "หนึ่งร้อยหนึ่ง" while 111 keeps
-                        ' "หนึ่งร้อยสิบเอ็ด".
-                        If mTmpNumber_Number = "0" And Len(mAmount) > 2 Then
+                        ' If this is the tens digit and 0, the number has three or more digits
+                        ' and the units digit (kept in mTmpNumber) is 1, the text built so far is
+                        ' replaced with "หนึ่ง". So 101 reads "หนึ่งร้อยหนึ่ง" while 111 keeps
+                        ' "หนึ่งร้อยสิบเอ็ด". A 0 in the ten millions keeps the lower text.
+                        If mTmpNumber_Number = "0" And Len(mAmount) > 2 And mCount = 1 Then
                             If mTmpNumber = "1" Then
                                 mTmpText = ""
                                 mTmpNumber_NumberText = "หนึ่ง"

@@ -80,7 +80,7 @@ Public Class DatabaseTests
         Assert.Equal(LANRERO.CalendarType.GregorianCalendar, LANRERO.UseCalendar)
         Assert.Equal(New Date(2024, 3, 5), CV.DateStringEN("2024/03/05"))
         Assert.Equal(Today.ToString("yyyy\/MM\/dd"), LANRERO.CurrentDate)
-        Assert.Equal(Today.ToString("yyyyMMdd"), LANRERO.CurrentDate_YYMMDD(""))
+        Assert.Equal(Today.ToString("yyMMdd"), LANRERO.CurrentDate_YYMMDD(""))
         Assert.Matches("^\d\d:\d\d:\d\d$", LANRERO.CurrentTime_HHmmss)
 
         Dim task As New LANRERO.TaskRecord With {.MainMenu = "Sys", .TaskID = "T7", .ScreenName = "frmLogin"}
