@@ -621,11 +621,7 @@ Public Class Database
         Return _Object
     End Function
 
-    ''' <summary>
-    ''' The Long is narrowed to Integer on return. A value outside the Integer range throws
-    ''' OverflowException there, outside the Try.
-    ''' </summary>
-    Protected Function Execute_Scalar_Long() As Integer
+    Protected Function Execute_Scalar_Long() As Long
         Try
             If LANRERO.DB_DRIVER = "MySQL ODBC" Then
                 cmdText = cmdText.Replace("ISNULL", "IFNULL")

@@ -406,6 +406,8 @@ Partial Public Class Transac
             cmdText = cmdText & ", TotalCoupon"
             cmdText = cmdText & " FROM Transac_Header"
             cmdText = cmdText & " WHERE TransacType IN (" & QuoteValueList(iDocType) & ")"
+            cmdText = cmdText & " AND DocDate BETWEEN " & CSQ(iFromDate) & " AND " & CSQ(iToDate)
+            cmdText = cmdText & " AND DocStatus IN (" & QuoteValueList(iDocStatus) & ")"
             If iModifiedOnly Then
                 ' NULL counts as not yet exported, matching the condition used by
                 ' Update_ExportFlag.
@@ -434,6 +436,8 @@ Partial Public Class Transac
             cmdText = cmdText & ", TotalCoupon"
             cmdText = cmdText & " FROM Transac_Header"
             cmdText = cmdText & " WHERE TransacType IN (" & QuoteValueList(iDocType) & ")"
+            cmdText = cmdText & " AND DocDate BETWEEN " & CSQ(iFromDate) & " AND " & CSQ(iToDate)
+            cmdText = cmdText & " AND DocStatus IN (" & QuoteValueList(iDocStatus) & ")"
             ' Unlike Lookup_Document_UpdateStk, False here adds no UpdateStk condition and returns
             ' both kinds.
             If iUpdateStk Then

@@ -76,7 +76,9 @@ Public Class TransacTests
         h.DocStatus = "P" : h.NetTotal = 214
         Assert.True(t.Update_TransacHeader(h))
         Dim l As Transac.TransacDetailType = Line("TRX-H1", "3", 1, 36)
+        l.TotalWeight = 3.5
         Assert.Equal(1S, t.EditTransacDetail(l))
+        Assert.Equal(3.5, CDbl(Scalar("SELECT TotalWeight FROM Transac_Detail WHERE DocNo = 'TRX-H1'")))
         Assert.Equal(36, t.GetQtyFromTransacDetail("TRX-H1", "3", Item1))
         Dim stored As DataRow = Query("SELECT DocStatus, NetTotal, ModifiedDate FROM Transac_Header WHERE DocNo = 'TRX-H1'").Rows(0)
         Assert.Equal("P", stored("DocStatus"))
@@ -291,6 +293,11 @@ Public Class TransacTests
         Assert.Contains("2089/02", Col(t.Select_EndPeriod(New DataSet, "2089/02").Tables("Period"), "Period"))
         Assert.Contains("2089", t.GetYear().Rows.Cast(Of DataRow).Select(Function(r) r("DocYear").ToString()))
         Assert.Equal(30L, t.Get_Coverage(VanNo, Item1, "2089/01", "2089/03"))
+        ' A total past the Integer range comes back whole.
+        Assert.True(t.Insert_TransacHeader(Hdr("TRX-PE4", "3", "2089/04/15", "P")))
+        Assert.Equal(1S, t.Insert_TransacDetail(Line("TRX-PE4", "3", 1, 2000000000)))
+        Assert.Equal(1S, t.Insert_TransacDetail(Line("TRX-PE4", "3", 2, 2000000000)))
+        Assert.Equal(4000000000L, t.Get_Coverage(VanNo, Item1, "2089/04", "2089/04"))
 
         Dim cash As DataTable = t.GetSalesHeaderCashByDateByStatus_("2089/01/01", "2089/02/28", "P", False).Tables("SalesHeaderCash")
         Assert.Equal(2, cash.Rows.Cast(Of DataRow).Count(Function(r) CStr(r("SalesNo")) = SalesNo))
@@ -307,6 +314,14 @@ Public Class TransacTests
         Dim l As Transac.TransacDetailType = Line("TRX-EX1", "3", 1, 12)
         l.ItemDisc = 4 : l.RTypeCode = "TRXR"
         Assert.Equal(1S, t.Insert_TransacDetail(l))
+        ' Readers by date and status leave out a cancelled document and one of another month.
+        Assert.True(t.Insert_TransacHeader(Hdr("TRX-EX2", "3", "2090/01/21", "C")))
+        Assert.True(t.Insert_TransacHeader(Hdr("TRX-EX3", "3", "2090/03/01", "P")))
+        For Each picked As DataTable In {t.Select_TransacHeader(New DataSet, "3", "2090/01/01", "2090/01/31", "P", True).Tables(0),
+                                         t.Select_TransacHeader(New DataSet, "3", "2090/01/01", "2090/01/31", "P", True, False).Tables(0),
+                                         t.GetTransacHeaderByDateByStatus11111("3", "2090/01/01", "2090/01/31", "P", True).Tables(0)}
+            Assert.Equal({"TRX-EX1"}, Col(picked, "DocNo").Where(Function(n) n.StartsWith("TRX-EX")))
+        Next
 
         Dim ds As New DataSet
         t.Select_Transac_Header(ds, "'3','4'", "'P','C'", True)
