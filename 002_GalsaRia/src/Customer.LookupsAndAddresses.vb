@@ -540,12 +540,16 @@ Partial Public Class Customer
 
             ' The sentinel " #1ALL" includes the leading space. Option Compare Text makes this
             ' match case-insensitive. If both arguments are the sentinel, only this branch runs,
-            ' and the trip group is filtered by the trimmed sentinel text itself.
+            ' and it takes every listed trip group as well.
             If iShopType = " #1ALL" Then
                 ' Customers whose shop type is not listed in ShopType, or is NULL, are left out
                 ' even under "all".
                 cmdText += " WHERE c.ShopTypeCode IN  (SELECT  ShopTypeCode  FROM  ShopType )"
-                cmdText += "  AND  c.GroupCode = " & CSQ(iTripGroupCode.Trim)
+                If iTripGroupCode = " #1ALL" Then
+                    cmdText += " AND c.GroupCode IN  (SELECT  GroupCode  FROM  TripGroup )"
+                Else
+                    cmdText += "  AND  c.GroupCode = " & CSQ(iTripGroupCode.Trim)
+                End If
                 ' Only status 1 is listed here, unlike the list views, which also admit status 2.
                 cmdText += " AND c.status  = 1 "
             ElseIf iTripGroupCode = " #1ALL" Then

@@ -253,8 +253,8 @@ Partial Public Class Customer
     End Function
 
     ''' <summary>
-    ''' This has no DiscPromByItem1 filter. Every promotion row of the customer, of every type, is
-    ''' overwritten with the same values, including the type itself.
+    ''' As in UpdateCustomerPromotion, only the customer's row of this DiscItem1 type is updated,
+    ''' but nothing is logged.
     ''' </summary>
     Public Function UpdateCustomerPromotion_Import(ByVal rCustProm As CustomerPromotion) As Boolean
         Try
@@ -280,6 +280,7 @@ Partial Public Class Customer
             cmdText += ",DirectShipPromByGroup2 = " & CSQ(rCustProm.DirectShipGroup2)
             cmdText += ",DirectShipPromByGroup3 = " & CSQ(rCustProm.DirectShipGroup3)
             cmdText += " WHERE RTRIM(CustNo) = " & CSQ(rCustProm.CustNo.Trim)
+            cmdText += " AND DiscPromByItem1 = " & CSQ(rCustProm.DiscItem1)
 
             recordAffect = Execute_NonQuery()
 

@@ -178,9 +178,13 @@ Public Class CustomerTests
         prom.DiscSeq = "CSTBD"
         prom.DiscItem1 = "BLL"
         Assert.True(cust.SaveCustomerPromotion(prom))
+        ' The import's update keeps to the row of its own type too.
+        prom.DiscSeq = "CSTBE"
+        Assert.True(cust.UpdateCustomerPromotion_Import(prom))
+        Assert.Equal("PriceList", Scalar("SELECT DiscSeq FROM CustomerPromotion WHERE CustNo = 'CSTPR' AND DiscPromByItem1 = 'PRL'"))
         Assert.True(cust.DeleteCustomer_PriceList("CSTPR"))
         Assert.Equal("", cust.GetPriceListNo("CSTPR"))
-        Assert.Equal("CSTBD", cust.GetDiscSeq("CSTPR"))
+        Assert.Equal("CSTBE", cust.GetDiscSeq("CSTPR"))
     End Sub
 
     <Fact>
@@ -278,12 +282,13 @@ Public Class CustomerTests
         cust.AddCustomer(rec)
         Exec("UPDATE Customer SET RouteNo = 'CSTLR' WHERE CustNo = 'CSTLM'", "DELETE FROM CustomerRoute WHERE CustNo = 'CSTLM'",
             "INSERT INTO CustomerRoute(CustNo, RouteNo) VALUES('CSTLM', 'CSTLR')", "DELETE FROM RouteInfo WHERE RouteNo = 'CSTLR'",
-            "INSERT INTO RouteInfo(RouteNo, SalesNo) VALUES('CSTLR', 'CSTLSALES')")
+            "INSERT INTO RouteInfo(RouteNo, SalesNo) VALUES('CSTLR', 'CSTLSALES')", "DELETE FROM ShopType WHERE ShopTypeCode = 'CSTLS'",
+            "INSERT INTO ShopType(ShopTypeCode) VALUES('CSTLS')", "DELETE FROM TripGroup WHERE GroupCode = 'CSTLG'", "INSERT INTO TripGroup(GroupCode) VALUES('CSTLG')")
         Dialogs.Shown()
         For Each t As DataTable In {cust.GetCustomerByCustName("Shop CSTLM").Tables(0), cust.GetCustomerByTripGroup("CSTLG"),
                                     cust.GetCustomerListByTripGroup_("CSTLG").Tables(0), cust.GetCustomerListByRouteNoByShopType("CSTLR", "CSTLS").Tables(0),
                                     cust.GetCustomerByRouteNoByShopType("CSTLR", "CSTLS").Tables(0), cust.GetCustomerByBetweenRouteNo("CSTLR", "CSTLR").Tables(0),
-                                    cust.GetCustomerAll().Tables(0)}
+                                    cust.GetCustomerAll().Tables(0), cust.Select_Customer_ListView_ByShopTypeByTripGroup(New DataSet, " #1ALL", " #1ALL").Tables(0)}
             Assert.Equal(5000.0, CDbl(t.Select("CustNo = 'CSTLM'").Single()("Limit")))
         Next
         Assert.Equal("CSTLM", cust.GetOneTimeCode("CSTLSALES"))
