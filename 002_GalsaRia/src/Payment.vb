@@ -8,6 +8,10 @@ Option Compare Text
 Public Class Payment
     Inherits Database
 
+    ' Transfer lines summed per document and invoice, so that an invoice on several lines of one
+    ' transfer document meets each payment line once and no amount is counted twice.
+    Private Const TransMoneyDetail_ByInvoice As String = "(SELECT DocNo, InvNo, SUM(NetAmt) AS NetAmt, SUM(TransferAmt) AS TransferAmt FROM TransMoneyDetail GROUP BY DocNo, InvNo)"
+
     ''' <summary>
     ''' The fields are Friend, so code outside this assembly cannot read them even though the
     ''' structure is Public.
@@ -482,7 +486,7 @@ Public Class Payment
             ' Each one must stay between its own join and the next JOIN keyword, or it attaches to
             ' the wrong table.
             If iModifiedOnly Then cmdText &= " AND (H.Export = 0 Or H.Export IS NULL)"
-            cmdText &= " INNER JOIN TransMoneyDetail TD ON D.InvNo = TD.InvNo " & _
+            cmdText &= " INNER JOIN " & TransMoneyDetail_ByInvoice & " TD ON D.InvNo = TD.InvNo " & _
                        "INNER JOIN TransMoneyHeader TH ON TD.DocNo = TH.DocNo"
             If iModifiedOnly Then cmdText &= " AND (TH.Export = 0 Or TH.Export IS NULL)"
             cmdText &= " GROUP BY D.InvNo,H.SalesNo,H.CustNo,H.TotalCash,H.TotalCheq,H.TotalDisc ,TD.NetAmt,TD.TransferAmt ,TH.DocNo,TH.DocDate " & _
@@ -549,7 +553,7 @@ Public Class Payment
             ' A bare JOIN here is an inner join, so payments with no transfer document are
             ' dropped.
             If iModifiedOnly Then cmdText &= " AND (H.Export = 0 Or H.Export IS NULL)"
-            cmdText &= " JOIN TransMoneyDetail TD ON D.InvNo = TD.InvNo " & _
+            cmdText &= " JOIN " & TransMoneyDetail_ByInvoice & " TD ON D.InvNo = TD.InvNo " & _
                        "INNER JOIN TransMoneyHeader TH ON TD.DocNo = TH.DocNo"
             If iModifiedOnly Then cmdText &= " AND (TH.Export = 0 Or TH.Export IS NULL)"
             cmdText &= " INNER JOIN Sales S ON H.SalesNo = S.SalesNo" & _
@@ -571,7 +575,7 @@ Public Class Payment
                       "FROM PaymentDetail D " & _
                       "INNER JOIN PaymentHeader H ON D.PaymentNo = H.PaymentNo AND H.PaymentStatus = 'P'"
             If iModifiedOnly Then cmdText &= " AND (H.Export = 0 Or H.Export IS NULL)"
-            cmdText &= " INNER JOIN TransMoneyDetail TD ON D.InvNo = TD.InvNo " & _
+            cmdText &= " INNER JOIN " & TransMoneyDetail_ByInvoice & " TD ON D.InvNo = TD.InvNo " & _
                        "INNER JOIN TransMoneyHeader TH ON TD.DocNo = TH.DocNo"
             If iModifiedOnly Then cmdText &= " AND (TH.Export = 0 Or TH.Export IS NULL)"
             cmdText &= " GROUP BY D.InvNo,H.SalesNo,H.CustNo,H.TotalCash,H.TotalCheq,H.TotalDisc ,TD.NetAmt,TD.TransferAmt ,TH.DocNo,TH.DocDate " & _
@@ -599,7 +603,7 @@ Public Class Payment
                       "FROM PaymentDetail D " & _
                       "INNER JOIN PaymentHeader H ON D.PaymentNo = H.PaymentNo AND D.PaymentType IN ('CA','CQ') AND H.PaymentStatus = 'P'"
             If iModifiedOnly Then cmdText &= " AND (H.Export = 0 Or H.Export IS NULL)"
-            cmdText &= " JOIN TransMoneyDetail TD ON D.InvNo = TD.InvNo " & _
+            cmdText &= " JOIN " & TransMoneyDetail_ByInvoice & " TD ON D.InvNo = TD.InvNo " & _
                        "INNER JOIN TransMoneyHeader TH ON TD.DocNo = TH.DocNo AND TH.DocStatus = 'N'"
             If iModifiedOnly Then cmdText &= " AND (TH.Export = 0 Or TH.Export IS NULL)"
             cmdText &= " INNER JOIN Sales S ON H.SalesNo = S.SalesNo" & _
@@ -628,7 +632,7 @@ Public Class Payment
             ' The document filter sits in the join condition, so only rows linked to iDocNo are
             ' grouped. Here iModifiedOnly checks only the transfer header, not
             ' PaymentHeader.Export.
-            cmdText &= " JOIN TransMoneyDetail TD ON D.InvNo = TD.InvNo " & _
+            cmdText &= " JOIN " & TransMoneyDetail_ByInvoice & " TD ON D.InvNo = TD.InvNo " & _
                        "INNER JOIN TransMoneyHeader TH ON TD.DocNo = TH.DocNo AND TH.DocNo = " & CSQ(iDocNo) & " AND TH.DocStatus = 'N'"
             If iModifiedOnly Then cmdText &= " AND (TH.Export = 0 Or TH.Export IS NULL)"
             cmdText &= " INNER JOIN Sales S ON H.SalesNo = S.SalesNo" & _
@@ -653,7 +657,7 @@ Public Class Payment
                       "FROM PaymentDetail D " & _
                       "INNER JOIN PaymentHeader H ON D.PaymentNo = H.PaymentNo AND H.PaymentStatus = 'P'"
             If iModifiedOnly Then cmdText &= " AND (H.Export = 0 Or H.Export IS NULL)"
-            cmdText &= " INNER JOIN TransMoneyDetail TD ON D.InvNo = TD.InvNo " & _
+            cmdText &= " INNER JOIN " & TransMoneyDetail_ByInvoice & " TD ON D.InvNo = TD.InvNo " & _
                        "INNER JOIN TransMoneyHeader TH ON TD.DocNo = TH.DocNo AND TH.DocStatus ='N'"
             If iModifiedOnly Then cmdText &= " AND (TH.Export = 0 Or TH.Export IS NULL)"
             cmdText &= " GROUP BY D.InvNo,H.PaymentNo,H.PaymentDate,H.SalesNo,H.CustNo,H.TotalCash,H.TotalCheq,H.TotalDisc,D.PaymentType ,TD.NetAmt,TD.TransferAmt ,TH.DocNo,TH.DocDate " & _
@@ -683,7 +687,7 @@ Public Class Payment
             ' Only TH.Export is checked here. Unlike the document-wide
             ' Select_Header_ByTransferMoney_Export overload, the payment header's own Export flag
             ' is not applied.
-            cmdText &= " INNER JOIN TransMoneyDetail TD ON D.InvNo = TD.InvNo " & _
+            cmdText &= " INNER JOIN " & TransMoneyDetail_ByInvoice & " TD ON D.InvNo = TD.InvNo " & _
                        "INNER JOIN TransMoneyHeader TH ON TD.DocNo = TH.DocNo AND TH.DocStatus ='N'"
             If iModifiedOnly Then cmdText &= " AND (TH.Export = 0 Or TH.Export IS NULL)"
             cmdText &= " GROUP BY D.CheqNo,D.InvNo,H.PaymentNo,H.PaymentDate,H.SalesNo,H.CustNo,H.TotalCash,H.TotalCheq,H.TotalDisc,D.PaymentType ,TD.NetAmt,TD.TransferAmt ,TH.DocNo,TH.DocDate " & _

@@ -191,7 +191,8 @@ Public Class PaymentTests
         AddLine("PMT-P10", "PMT-PINV10", "CA", 70)
         AddLine("PMT-P10", "PMT-PINV10", "CN", 5)
         Exec("INSERT INTO TransMoneyHeader(DocNo, DocDate, TransferNo, NetTotal, TransferTotal, DocStatus) VALUES('PMT-PT1', '2001/05/02', 'TR-1', 70, 70, 'N')")
-        Exec("INSERT INTO TransMoneyDetail(DocNo, Seq, InvNo, NetAmt, TransferAmt) VALUES('PMT-PT1', 1, 'PMT-PINV10', 70, 70)")
+        ' The invoice stands on two transfer lines; each payment line still counts once.
+        Exec("INSERT INTO TransMoneyDetail(DocNo, Seq, InvNo, NetAmt, TransferAmt) VALUES('PMT-PT1', 1, 'PMT-PINV10', 40, 40), ('PMT-PT1', 2, 'PMT-PINV10', 30, 30)")
         Dim p As New Payment, ds As New DataSet
 
         Assert.Equal("PMT-PINV10", p.Get_InvNo("PMT-P10"))
@@ -201,7 +202,7 @@ Public Class PaymentTests
         Assert.True(p.Select_Header_ByTransferMoney_Export(ds, "PMT-PT1", True))
         Dim head As DataRow = ds.Tables("PaymentHeader").Select("TransferNo = 'PMT-PT1'").Single()
         Assert.Equal("BT", head("PaymentCode"))
-        Assert.Equal(70.0, CDbl(head("PaymentAmt")))
+        Assert.Equal({70.0, 70.0}, {CDbl(head("PaymentAmt")), CDbl(head("NetAmt"))})
         Dim lines As New DataSet
         Assert.True(p.Select_Detail_ByTransferMoney_Export(lines, "PMT-PS10", "PMT-PC10", "PMT-PT1", "2001/05/02", "2001/05/01", "CA", False, True))
         Assert.Equal(70.0, CDbl(lines.Tables("PaymentDetail").Rows.Cast(Of DataRow).Single()("InvoiceAmount")))
